@@ -1,0 +1,19 @@
+Imports System.Configuration
+Imports System.IO
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Creates the tests' SQLite database afresh from the library's Schema.sql, once a run.
+''' </summary>
+Public Class DatabaseFixture
+    Public Sub New()
+        File.Delete(Split(ConfigurationManager.AppSettings("DataSource"), "=")(1))
+        RALNETEC.DataAccess.UpdateData(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Schema.sql")))
+    End Sub
+End Class
+
+<CollectionDefinition("Database")>
+Public Class DatabaseCollection
+    Implements ICollectionFixture(Of DatabaseFixture)
+End Class
