@@ -1,3 +1,12 @@
 CREATE TABLE ClassIdentity (ClsId INTEGER PRIMARY KEY, TableName TEXT, Id INTEGER);
 CREATE TABLE BPPMC_ChallanBudgetDetails (ID INTEGER PRIMARY KEY, ValueID INTEGER, ChallanID INTEGER, BudgetID INTEGER, Amount REAL);
 CREATE TABLE NT_FireNOC (FireNOCID INTEGER PRIMARY KEY, ProposalID INTEGER, OutwardNo TEXT, FireNOCDate DATETIME, FireNOCRemarks TEXT);
+CREATE TABLE NT_SEAppointLetter (SEAppointmentID INTEGER PRIMARY KEY, ProposalID INTEGER, SEID INTEGER, IsSiteAddressMentioned INTEGER, SEAppointmentDate DATETIME, SEAppointmentRemarks TEXT);
+CREATE TABLE NT_WaterPortabilityReport (ReportID INTEGER PRIMARY KEY, ProposalID INTEGER, LabName TEXT, ReportDate DATETIME, IsPortable REAL, SpecialCondition TEXT, ReportRemarks TEXT);
+CREATE TABLE NT_OwnerPAHAffdvtWater (AffidavitID INTEGER PRIMARY KEY, ProposalID INTEGER, OutwardNo TEXT, AffidavitDate DATETIME, AffidavitRemarks TEXT);
+CREATE TABLE NT_TitleSearchReport (ReportID INTEGER PRIMARY KEY, ProposalID INTEGER, AdvFirstName TEXT, AdvMiddleName TEXT, AdvLastName TEXT, ReportDate DATETIME, SearchReceiptNo TEXT, ReportRemarks TEXT);
+CREATE TABLE NT_MAHADALeaseDeed (MahadaID INTEGER PRIMARY KEY, ProposalID INTEGER, LeaseEndDate DATETIME, MahadaRemark TEXT);
+CREATE TABLE NT_DrainageNOC (DrainageNOCID INTEGER PRIMARY KEY, ProposalID INTEGER, OutwardNo TEXT, IsBasement INTEGER, DrainageNOCDate DATETIME, DrainageNOCRemarks TEXT);
+CREATE TABLE NT_DevelopmentLayout (DevLayoutID INTEGER PRIMARY KEY, ProposalID INTEGER, OutwardNo TEXT, DevLayoutDate DATETIME, DevLayoutRemarks TEXT);
+CREATE TABLE NT_WaterNOC (WaterNOCID INTEGER PRIMARY KEY, ProposalID INTEGER, OutwardNo TEXT, WaterNOCDate DATETIME, WaterNOCRemarks TEXT);
+CREATE TABLE NT_TenementNOC (TenementNOCID INTEGER PRIMARY KEY, ProposalID INTEGER, TenementNOCDate DATETIME, IsNOCGivenAllTenements INTEGER, TenementNOCRemarks TEXT);
