@@ -1,3 +1,17 @@
 CREATE TABLE ClassIdentity (ClsId INTEGER PRIMARY KEY, TableName TEXT, Id INTEGER);
 CREATE TABLE BPPMC_ChallanBudgetDetails (ID INTEGER PRIMARY KEY, ValueID INTEGER, ChallanID INTEGER, BudgetID INTEGER, Amount REAL);
 CREATE TABLE NT_FireNOC (FireNOCID INTEGER PRIMARY KEY, ProposalID INTEGER, OutwardNo TEXT, FireNOCDate DATETIME, FireNOCRemarks TEXT);
+CREATE TABLE NT_PropCardHead (CardID INTEGER PRIMARY KEY, ProposalID INTEGER, CardCount INTEGER, CardRemarks TEXT);
+CREATE TABLE NT_PropCardDetails (ID INTEGER PRIMARY KEY, CardID INTEGER, CardNo INTEGER, ProposalID INTEGER, SurveyNo TEXT, SheetNo TEXT, CardDate DATETIME, OwnerCount INTEGER, CumulativeArea REAL, AreaDivision TEXT, AreaGroupCount INTEGER, PAHCount INTEGER, PAHGroupCount INTEGER, BIChecked INTEGER);
+CREATE TABLE NT_PropCardOwnerDetails (ID INTEGER PRIMARY KEY, CardID INTEGER, ProposalID INTEGER, OwnerName TEXT, IsProposer INTEGER, IndivisualArea REAL, OwnerGroupNo TEXT, OwnerSignStatus TEXT, Encumbrances TEXT, OwnerType TEXT, BIChecked INTEGER);
+CREATE TABLE NT_PropCardAttorGrpDetails (ID INTEGER PRIMARY KEY, CardID INTEGER, ProposalID INTEGER, HolderName TEXT, GroupNo TEXT, PAHSigned INTEGER, BIChecked INTEGER);
+CREATE TABLE NT_PropCardAttorDetails (ID INTEGER PRIMARY KEY, CardID INTEGER, ProposalID INTEGER, HolderName TEXT, GivenByName TEXT, Area REAL, RegNo TEXT, BIChecked INTEGER);
+CREATE TABLE NT_ExtractHead (ExtractID INTEGER PRIMARY KEY, ProposalID INTEGER, UtaraCount INTEGER, ExtractRemarks TEXT);
+CREATE TABLE NT_ExtractDetails (ID INTEGER PRIMARY KEY, ExtractID INTEGER, ProposalID INTEGER, UtaraNo INTEGER, SurveyNo TEXT, HissaNo TEXT, UtaraDate DATETIME, PossesionCategory TEXT, OwnerCount INTEGER, UtaraArea REAL, AreaDivision TEXT, PAHCount INTEGER, PAHGroupCount INTEGER, BIChecked INTEGER);
+CREATE TABLE NT_ExtractOwnershipDetails (ID INTEGER PRIMARY KEY, ExtractID INTEGER, ProposalID INTEGER, OwnerName TEXT, IsProposer INTEGER, IndivisualArea REAL, OwnerGroupNo TEXT, OwnerGroupStatus TEXT, Encumbrances TEXT, BIChecked INTEGER);
+CREATE TABLE NT_ExtractAttornyGroupDetails (ID INTEGER PRIMARY KEY, ExtractID INTEGER, ProposalID INTEGER, HolderName TEXT, GroupNo TEXT, PAHSigned INTEGER, BIChecked INTEGER);
+CREATE TABLE NT_ExtractAttornyDetails (ID INTEGER PRIMARY KEY, ExtractID INTEGER, ProposalID INTEGER, HolderName TEXT, GivenByName TEXT, Area REAL, RegNo TEXT, BIChecked INTEGER);
+CREATE TABLE NT_PlotAmalgamation (PlotAmalgamationID INTEGER PRIMARY KEY, ProposalID INTEGER, OutwardNo TEXT, PlotArea REAL, PlotAmalgamationDate DATETIME, PlotAmalgamationRemarks TEXT);
+CREATE TABLE NT_PlotSubdivision (PlotSubdivisionID INTEGER PRIMARY KEY, ProposalID INTEGER, OutwardNo TEXT, PlotArea REAL, PlotSubdivisionDate DATETIME, PlotSubdivisionRemarks TEXT);
+CREATE TABLE NT_CharityRegistration (CharityRegID INTEGER PRIMARY KEY, ProposalID INTEGER, TrustRegNo TEXT, RegDate DATETIME, RegUnder TEXT, ExtraFSIDemand INTEGER, NOCAttached INTEGER, AimsObjectAttached INTEGER, CharityRegRemarks TEXT);
+CREATE TABLE NT_Bform (BFormID INTEGER PRIMARY KEY, ProposalID INTEGER, OutWordNo TEXT, BFormDate DATETIME, FinalPlotNo TEXT, FinalPlotArea REAL, TownPlanScheme TEXT, IsBetterMentReq INTEGER, ChallanNo TEXT, ChallanDate DATETIME, BFormRemaks TEXT);
