@@ -44,6 +44,32 @@ Public Class PropertyTemplatesTests
     End Sub
 
     <Fact>
+    Public Sub PropertyCardLinesAndChangesStayWithTheirOwnCard()
+        Dim oFirst As New NTPropertyCard With {.ProposalID = 7502, .CardCount = 1, .CardRemarks = "First"}
+        Dim oSecond As New NTPropertyCard With {.ProposalID = 7502, .CardCount = 1, .CardRemarks = "Second"}
+        oFirst.Save()
+        oSecond.Save()
+        oFirst.CreateNTPropertyCardDetails(7502, 1, "S/1", "SH/1", #5/6/2025#, 1, 100, "Whole", 1, 0, 0, 1)
+        oFirst.CreateNTPropertyCardDetails(7502, 2, "S/2", "SH/1", #5/7/2025#, 1, 200, "Whole", 1, 0, 0, 1)
+        oSecond.CreateNTPropertyCardDetails(7502, 1, "S/9", "SH/2", #5/8/2025#, 1, 900, "Whole", 1, 0, 0, 1)
+        oFirst.CreateNTPropertyCardAttornyDetails(7502, "Holder A", "Owner A", 100, "R/1", 1)
+        oSecond.CreateNTPropertyCardAttornyDetails(7502, "Holder B", "Owner B", 900, "R/2", 1)
+
+        Assert.Equal(2, oFirst.GetNTPropertyCardDetailsByID(oFirst.CardID).Rows.Count)
+        Dim oLines As DataTable = oFirst.GetNTPropertyCardDetailsByID(oFirst.CardID, 0, 2)
+        Assert.Equal(1, oLines.Rows.Count)
+        Assert.Equal("S/2", oLines.Rows(0)("SurveyNo"))
+
+        oSecond.CardRemarks = "Second, changed"
+        oSecond.Save()
+        oSecond.UpdateNTPropertyCardAttornyDetails(7502, "Holder B", "Owner B", 900, "R/3", 1)
+        Assert.Equal("First", New NTPropertyCard().GetNTPropertyCardHeadByID(7502, oFirst.CardID).CardRemarks)
+        Assert.Equal("Second, changed", New NTPropertyCard().GetNTPropertyCardHeadByID(7502, oSecond.CardID).CardRemarks)
+        Assert.Equal("R/1", oFirst.GetNTPropertyCardAttornyDetailsByID(oFirst.CardID).Rows(0)("RegNo"))
+        Assert.Equal("R/3", oSecond.GetNTPropertyCardAttornyDetailsByID(oSecond.CardID).Rows(0)("RegNo"))
+    End Sub
+
+    <Fact>
     Public Sub ExtractHeadAndLinesAreSavedListedAndChanged()
         Dim oExtract As New NTExtract With {.ProposalID = 7511, .UtaraCount = 2, .ExtractRemarks = "7/12 on file"}
         Dim lID As Long = oExtract.Save()
