@@ -1,3 +1,12 @@
 CREATE TABLE ClassIdentity (ClsId INTEGER PRIMARY KEY, TableName TEXT, Id INTEGER);
 CREATE TABLE BPPMC_ChallanBudgetDetails (ID INTEGER PRIMARY KEY, ValueID INTEGER, ChallanID INTEGER, BudgetID INTEGER, Amount REAL);
 CREATE TABLE NT_FireNOC (FireNOCID INTEGER PRIMARY KEY, ProposalID INTEGER, OutwardNo TEXT, FireNOCDate DATETIME, FireNOCRemarks TEXT);
+CREATE TABLE NT_AllotmentLetterSociety (AllotmentLetterID INTEGER PRIMARY KEY, ProposalID INTEGER, NameOfSociety TEXT, AllotmentDate DATETIME, Address TEXT, Area REAL, PersonToAllot TEXT, ConditionInLetter TEXT, AllotmentLetterRemarks TEXT);
+CREATE TABLE NT_WaterYieldReport (YieldReportID INTEGER PRIMARY KEY, ProposalID INTEGER, CompanyName TEXT, YieldDate DATETIME, YieldQuantity REAL, YieldMethod TEXT, YieldRemarks TEXT);
+CREATE TABLE NT_AuthorityLetter (AuthorityLetterID INTEGER PRIMARY KEY, ProposalID INTEGER, IsStampProper INTEGER, LetterGivenBy TEXT, ArchitectID INTEGER, LetterDate DATETIME, LetterRemarks TEXT);
+CREATE TABLE NT_NAOrder (NAOrderID INTEGER PRIMARY KEY, ProposalID INTEGER, NAOrderNO TEXT, NAOrderDate DATETIME, LandArea REAL, AreaForNAOrder TEXT, ResiArea REAL, CommercailArea REAL, NAOrderRemarks TEXT);
+CREATE TABLE NT_SocietyNOC (SocietyNOCID INTEGER PRIMARY KEY, ProposalID INTEGER, NameOfSociety TEXT, SocietyNOCDate DATETIME, AddressInNOC TEXT, AreaInNOC TEXT, ToWhomNOCGiven TEXT, ConditionsInNOC TEXT, SocietyNOCRemarks TEXT);
+CREATE TABLE NT_DevelopmentAgreement (DevAgreementID INTEGER PRIMARY KEY, ProposalID INTEGER, IsAgrreementReg INTEGER, AreaMentioned REAL, NameOfDeveloper TEXT, AddressOfDeveloper TEXT, DevlopmentAgreementRemarks TEXT);
+CREATE TABLE NT_TPOpinion (TPOpinionID INTEGER PRIMARY KEY, ProposalID INTEGER, OutwardNo TEXT, TPOpinionDate DATETIME, FinalPlotNo TEXT, OwnerName TEXT, IsBetterMentChg INTEGER, TPODetails TEXT, TPORemarks TEXT);
+CREATE TABLE NT_ArchOrLERegistration (RegistrationID INTEGER PRIMARY KEY, ProposalID INTEGER, ArchOrEngrSelected INTEGER, ArchOrEngrID INTEGER, RegistrationRemarks TEXT);
+CREATE TABLE NT_StructuralStability (StructStabilityID INTEGER PRIMARY KEY, ProposalID INTEGER, SEID INTEGER, ReportDate DATETIME, ReportSignBy TEXT, ExistingFloorGiven INTEGER, ExistingFloorUnstable INTEGER, ReportRemarks TEXT);
