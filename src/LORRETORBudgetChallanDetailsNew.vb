@@ -232,7 +232,9 @@ Public Class LORRETORBudgetChallanDetailsNew
                 End If
             End If
 
-            GetData(lstrSQL, "", Nothing, "DataSource")
+            Dim lDataset As DataTable = GetData(lstrSQL, "", Nothing, "DataSource").Tables(0)
+            pvCount = lDataset.Rows.Count()
+            GetChallanBudget = lDataset
         Catch ex As Exception
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "LORRETORBudgetChallanDetailsNew", "GetBudgetMaster", ex.Message)
         Finally
