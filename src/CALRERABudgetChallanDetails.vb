@@ -82,8 +82,7 @@ Public Class CALRERABudgetChallanDetails
                 lsSql.Append(" INSERT INTO CALRERA_ChallanBudgetDetails(ChallanID ,BudgetID,Amount, Area) ")
                 lsSql.Append(" VALUES(").Append(ChallanId).Append(","c).Append(BudgetID)
                 lsSql.Append(","c).Append(Amount).Append(","c).Append(Area).Append(")"c)
-                ' ChallanId takes whatever AddData returns for the new row.
-                ChallanId = clsDataAccessFunctions.AddData(lsSql.ToString, "CALRERA_ChallanBudgetDetails", "DataSource")
+                clsDataAccessFunctions.AddData(lsSql.ToString, "CALRERA_ChallanBudgetDetails", "DataSource")
             End If
         Catch ex As Exception
             clsFunctions.ErrorLog(Date.Now, "csFormsTemplates", "CALRERABudgetChallanDetails", "Save", ex.Message)
@@ -185,6 +184,12 @@ Public Class CALRERABudgetChallanDetails
             ' Return the count of Items in the Items collection.
             Return mAL.Count
 
+        End Get
+    End Property
+
+    Default Public ReadOnly Property Item(ByVal index As Integer) As CALRERABudgetChallanDetails
+        Get
+            Return mAL(index)
         End Get
     End Property
 
