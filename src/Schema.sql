@@ -33,3 +33,5 @@ CREATE TABLE NT_DevelopmentAgreement (DevAgreementID INTEGER PRIMARY KEY, Propos
 CREATE TABLE NT_TPOpinion (TPOpinionID INTEGER PRIMARY KEY, ProposalID INTEGER, OutwardNo TEXT, TPOpinionDate DATETIME, FinalPlotNo TEXT, OwnerName TEXT, IsBetterMentChg INTEGER, TPODetails TEXT, TPORemarks TEXT);
 CREATE TABLE NT_ArchOrLERegistration (RegistrationID INTEGER PRIMARY KEY, ProposalID INTEGER, ArchOrEngrSelected INTEGER, ArchOrEngrID INTEGER, RegistrationRemarks TEXT);
 CREATE TABLE NT_StructuralStability (StructStabilityID INTEGER PRIMARY KEY, ProposalID INTEGER, SEID INTEGER, ReportDate DATETIME, ReportSignBy TEXT, ExistingFloorGiven INTEGER, ExistingFloorUnstable INTEGER, ReportRemarks TEXT);
+CREATE TABLE CALRERA_BudgetMaster (ID INTEGER PRIMARY KEY, BudgetHead TEXT, BudgetCode INTEGER, Type TEXT, Description TEXT, ParentID INTEGER);
+CREATE TABLE CALRERA_ChallanBudgetDetails (ChallanID INTEGER, BudgetID INTEGER, Amount REAL, Area REAL);
