@@ -138,7 +138,7 @@ Public Class NTDevelopmentZone
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTDevelopmentZone", "CreateNTDevelopmentZoneDetails", ex.Message)
         End Try
     End Function
-    Public Function UpdateNTDevelopmentZoneDetails(ByVal DemarcationID As Long, ByVal OutwardNo As String, ByVal OutwardDate As Date, ByVal RoadWideningEffect As Byte, ByVal ZoneMapDetails As Date)
+    Public Function UpdateNTDevelopmentZoneDetails(ByVal DemarcationID As Long, ByVal OutwardNo As String, ByVal OutwardDate As Date, ByVal RoadWideningEffect As Byte, ByVal ZoneMapDetails As String)
         Dim lsSQL As New StringBuilder
         Dim lblnTransOn As Boolean
         Try

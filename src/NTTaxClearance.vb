@@ -68,7 +68,7 @@ Public Class NTTaxClearance
         Dim lyNTTaxCertificate As NTTaxClearance
         Try
             loSQL.Append("SELECT CertificateID, ProposalID, ExtractID, CertificateRemarks ")
-            loSQL.Append("FROM NT_TaxClearanceHead ")
+            loSQL.Append("FROM NT_TaxCertificateHead ")
             loSQL.Append("WHERE ProposalID = " & plProposalID)
             If plCertificateID <> 0 Then
                 loSQL.Append(" AND CertificateID = " & plCertificateID)
@@ -96,7 +96,7 @@ Public Class NTTaxClearance
         Dim loSQL As New StringBuilder()
         Dim llRet As Boolean
         Try
-            loSQL.Append("UPDATE NT_TaxClearanceHead ").Append("SET ProposalID = ").Append(mlProposalID & ", ")
+            loSQL.Append("UPDATE NT_TaxCertificateHead ").Append("SET ProposalID = ").Append(mlProposalID & ", ")
             loSQL.Append("ExtractID = ").Append(mlExtractID & ", ").Append("CertificateRemarks = ").Append(GetQuote(msCertificateRemarks))
             loSQL.Append(" WHERE CertificateID = ").Append(mlCertificateID)
             llRet = BeginTrans("TCDataSource")
