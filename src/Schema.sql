@@ -1,3 +1,13 @@
 CREATE TABLE ClassIdentity (ClsId INTEGER PRIMARY KEY, TableName TEXT, Id INTEGER);
 CREATE TABLE BPPMC_ChallanBudgetDetails (ID INTEGER PRIMARY KEY, ValueID INTEGER, ChallanID INTEGER, BudgetID INTEGER, Amount REAL);
 CREATE TABLE NT_FireNOC (FireNOCID INTEGER PRIMARY KEY, ProposalID INTEGER, OutwardNo TEXT, FireNOCDate DATETIME, FireNOCRemarks TEXT);
+CREATE TABLE NT_FerfarHead (FerfarID INTEGER PRIMARY KEY, ProposalID INTEGER, NoOfFerfar INTEGER, FerfarRemarks TEXT);
+CREATE TABLE NT_FerfarDetails (ID INTEGER PRIMARY KEY, FerfarID INTEGER, FerfarDetails TEXT);
+CREATE TABLE NT_DemarcationHead (DemarcationID INTEGER PRIMARY KEY, ProposalID INTEGER, NoOfDemarcations INTEGER, SubmissionDate DATETIME, DemarcationRemarks TEXT);
+CREATE TABLE NT_DemarcationDetails (ID INTEGER PRIMARY KEY, DemarcationID INTEGER, MeasurementRegNo TEXT, MeasurementDate DATETIME);
+CREATE TABLE NT_DevelopmentZoneHead (ZoneMapID INTEGER PRIMARY KEY, ProposalID INTEGER, ZoneMapRemarks TEXT);
+CREATE TABLE NT_DevelopmentZoneDetails (ID INTEGER PRIMARY KEY, ZoneMapID INTEGER, DemarcationID INTEGER, OutwardNo TEXT, OutwardDate DATETIME, RoadWideningEffect INTEGER, ZoneMapDetails TEXT);
+CREATE TABLE NT_TaxCertificateHead (CertificateID INTEGER PRIMARY KEY, ProposalID INTEGER, ExtractID INTEGER, CertificateRemarks TEXT);
+CREATE TABLE NT_TaxClearanceDetails (ID INTEGER PRIMARY KEY, CertificateID INTEGER, OwnerID INTEGER, OutwardNo TEXT, OutwardDate DATETIME, ValidTillDate DATETIME);
+CREATE TABLE NT_LandAquisition (LandAcqID INTEGER PRIMARY KEY, ProposalID INTEGER, OutwardNo TEXT, AcqDate DATETIME, IsAffectedRoadWidening INTEGER, RoadWideningMap INTEGER, RoadWdnOutwardNo TEXT, RoadWdnOutwardDate DATETIME, IsAffectedResrv INTEGER, ReservationMap INTEGER, ResrvOutwardNo TEXT, ResrvOutwardDate DATETIME, IsAcqInitiated INTEGER, AcqArea REAL, PurposeAcqProceed TEXT, AcqProceedDate DATETIME, GBStandingResoNo TEXT, ResolutionDate DATETIME, PresentStage TEXT, AwardNo TEXT, CompensationGiven TEXT, PossesionOfLand TEXT, IsLORRETORNameAdded INTEGER, LandAcqRemarks TEXT);
+CREATE TABLE NT_DPOpinion (DPOpinoinID INTEGER PRIMARY KEY, ProposalID INTEGER, OutWardNo TEXT, DPopnoinDate DATETIME, PropertyAddress TEXT, Zone TEXT, IsAffectedResrvation INTEGER, TypeOfReservation TEXT, IsAffectedRoad INTEGER, DPRoadWidth REAL, RPRoadWidth REAL, DP205RoadWidth REAL, DP215RoadWidth REAL, IsFromSanctionLayout INTEGER, PlotDimensions REAL, IsPlotDimensionMatch INTEGER, IsRevisedLayoutReq INTEGER, IsSubAmalgmationLayout INTEGER, SanctionNo TEXT, SanctionDate DATETIME, IsSpecialCondition INTEGER, IsTownPlannigScheme INTEGER, FinalPlotNo TEXT, IsBettermentChrgPaid INTEGER, IsDevZonigMap INTEGER, DPopnionRemarks TEXT);
