@@ -117,12 +117,13 @@ Public Module clsDataAccessFunctions
         Dim lRows As Long
         For Each sStatement As String In psSql.Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
             If sStatement.TrimStart().StartsWith("DECLARE", StringComparison.OrdinalIgnoreCase) Then Continue For
+            Dim oSet As Match = moSet.Match(sStatement)
+            If oSet.Success Then sStatement = oSet.Groups(2).Value
             For Each oPair As KeyValuePair(Of String, Object) In oValues
                 sStatement = Regex.Replace(sStatement, oPair.Key & "\b", Convert.ToString(oPair.Value, CultureInfo.InvariantCulture))
             Next
-            Dim oSet As Match = moSet.Match(sStatement)
             If oSet.Success Then
-                oValues(oSet.Groups(1).Value) = GetValue("SELECT " & oSet.Groups(2).Value, psDataSource)
+                oValues(oSet.Groups(1).Value) = GetValue("SELECT " & sStatement, psDataSource)
             Else
                 lRows = Execute(sStatement, psDataSource)
             End If
