@@ -452,6 +452,7 @@ Public Class LORRETORProposal
             sSql = sSql & ")" & vbCrLf
             clsDataAccessFunctions.AddData(sSql, "BPPMCIdentityTable", "DataSource")
 
+            Me.ProposalID = lProposalID
             CreateProposal = Me.ProposalID
             clsDataAccessFunctions.CommitTrans(bIsTransBegun, "DataSource")
         Catch objException As Exception
@@ -475,7 +476,7 @@ Public Class LORRETORProposal
                     " ProposalType, ProposalOtherType, PlotChecklist, PlotArea, FSI, CaseTrack, " & vbCrLf & _
                     " DocCheckList, SiteVisitCheckList, CaseSubType, CaseDept , Title , BIAECheck , ScrutinyFees, " & _
                      "ProposalStatus, ApprovalDate  "
-            sSql = sSql & " FROM BPBPPMC_TemplateProposals WHERE " & Me.GetProposalSQLCondition(plFlag, pvFlagValue)
+            sSql = sSql & " FROM BPPMC_TemplateProposals WHERE " & Me.GetProposalSQLCondition(plFlag, pvFlagValue)
             dsProposal = clsDataAccessFunctions.GetData(sSql, "", Nothing, "DataSource")
             Ini_LORRETORProposal(dsProposal.Tables(0).Rows(0))
         Catch objException As Exception
@@ -558,7 +559,7 @@ Public Class LORRETORProposal
 
     Function UpdateProposal()
         Try
-            Dim sSql As String = "UPDATE LORRETOR_TemplateProposals SET "
+            Dim sSql As String = "UPDATE BPPMC_TemplateProposals SET "
 
             sSql = sSql & " DocId  =  " & mlDocId
             sSql = sSql & " , TempNo =  " & clsFunctions.GetQuote(msTempNo, False)
