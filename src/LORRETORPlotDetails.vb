@@ -244,7 +244,7 @@ Public Class LORRETORPlotDetails
             lsSQL = lsSQL & " West, West_Value, East, East_Value , IndexValue, ReadyRecValue"
             ' pvFlagValue is passed on as a whole array; the condition builder reads its elements
             ' by position.
-            lsSQL = lsSQL & " FROM LORRETOR_PlotDetails WHERE " & Me.GetPlotDetailsSQLCondition(plFlag, pvFlagValue)
+            lsSQL = lsSQL & " FROM BPPMC_PlotDetails WHERE " & Me.GetPlotDetailsSQLCondition(plFlag, pvFlagValue)
             lpDataSet = DataAccess.clsDataAccessFunctions.GetData(lsSQL, "", Nothing, "DataSource")
             ' Only row 0 is used, so any further matches are ignored. An empty result throws here
             ' and goes to the log.
@@ -309,7 +309,7 @@ Public Class LORRETORPlotDetails
 
 
             Dim lsSQL As String
-            lsSQL = "UPDATE LORRETOR_PlotDetails SET "
+            lsSQL = "UPDATE BPPMC_PlotDetails SET "
             ' ProposalID is set to its own current value, so the row stays keyed by the same ID
             ' the WHERE clause matches.
             lsSQL = lsSQL & " ProposalID  =  " & mlProposalID & "," & vbNewLine & _
