@@ -1,3 +1,7 @@
 CREATE TABLE ClassIdentity (ClsId INTEGER PRIMARY KEY, TableName TEXT, Id INTEGER);
 CREATE TABLE BPPMC_ChallanBudgetDetails (ID INTEGER PRIMARY KEY, ValueID INTEGER, ChallanID INTEGER, BudgetID INTEGER, Amount REAL);
 CREATE TABLE NT_FireNOC (FireNOCID INTEGER PRIMARY KEY, ProposalID INTEGER, OutwardNo TEXT, FireNOCDate DATETIME, FireNOCRemarks TEXT);
+CREATE TABLE BPPMC_TemplateChallan (ChallanId INTEGER, ProposalID INTEGER, BCP_No TEXT, Area TEXT, Owner_Name TEXT, Architect_Name TEXT, Address TEXT, DeptType TEXT, CreatedOn DATETIME, LastModified DATETIME, CreatorClsId INTEGER, CreatorId INTEGER, ChallanNo TEXT, Challandate DATETIME, ChallanType TEXT, TotalChallanAmount REAL, TotalRadaRodaCharges REAL, PaymentMode TEXT, ChqDDNo TEXT, BranchName TEXT, BankName TEXT, PaymentDate DATETIME);
+CREATE TABLE BPPMC_TemplateChallanDetails (ValueId INTEGER, ChallanId INTEGER, ScrutinyAmount REAL, DevelopmentCharges REAL, BalconyCharges REAL, StaircaseCharges REAL, PassageCharges REAL, HardShipCharges REAL, LiftMachineRoomCharges REAL, RadaRodaChrges REAL, BasementChrges REAL, RadaRodaComboChrges REAL, RadaRodaComboHead TEXT);
+CREATE TABLE BPPMC_ReconciliationChallan ([Sr.No] INTEGER, ChallanId INTEGER, ProposalID INTEGER, ChallanNo TEXT, PaymentMode TEXT, DraftChqNo TEXT, BankName TEXT, BranchName TEXT, ChallanAmount REAL, PaymentDate DATETIME, ReconcileDate DATETIME, DeptType TEXT);
+CREATE TABLE LORRETOR_BudgetMaster (Id INTEGER, BudgetHead TEXT, BudgetCode INTEGER, Type TEXT, Description TEXT);
