@@ -219,6 +219,14 @@ Public Class LORRETORChallan
             msDeptType = Value
         End Set
     End Property
+    Public Property ChallanDetails() As LORRETORChallanDetails
+        Get
+            Return moLORRETORChallanDetails
+        End Get
+        Set(ByVal Value As LORRETORChallanDetails)
+            moLORRETORChallanDetails = Value
+        End Set
+    End Property
 
     ''' <summary>
     ''' Takes a new ID, writes the detail lines and then the header row in one transaction. Returns
@@ -367,12 +375,12 @@ Public Class LORRETORChallan
             ' A nonzero proposal ID gives a complete WHERE clause, so every later filter starts
             ' with AND.
             If (mlProposalID <> 0) Then
-                lsSql = lsSql & " FROM LORRETOR_TemplateChallan WHERE ProposalID = " & mlProposalID
+                lsSql = lsSql & " FROM BPPMC_TemplateChallan WHERE ProposalID = " & mlProposalID
             ElseIf (mlProposalID = 0) Then
                 ' With no proposal filter the clause ends in a dangling AND, so whichever filter
                 ' comes next must be added without its own leading AND. For example, proposal 0
                 ' and type "NC" give "(ProposalID = 0 OR 1=1) AND ChallanType = 'NC'".
-                lsSql = lsSql & " FROM LORRETOR_TemplateChallan WHERE (ProposalID = " & mlProposalID & " OR 1=1) AND "
+                lsSql = lsSql & " FROM BPPMC_TemplateChallan WHERE (ProposalID = " & mlProposalID & " OR 1=1) AND "
             End If
 
             ' Quotes are doubled before the value goes into the SQL text, so a name such as O'Neil
@@ -417,8 +425,8 @@ Public Class LORRETORChallan
             End If
             '--- If Fromdate is Blank set Fromdate as 01/01/1900
             If Len(Trim(pdtFromDate)) = 0 Then pdtFromDate = CDate("01/01/1900")
-            '--- If Todate is Blank set Fromdate as Todays date
-            If Len(Trim(pdtToDate)) = 0 Then pdtFromDate = Today
+            '--- If Todate is Blank (01/01/1900) set Todate as Todays date
+            If pdtToDate = #1/1/1900# Then pdtToDate = Today
 
             ' The date range is always added, so it closes the dangling AND when proposal, type
             ' and number are all left at their defaults.
@@ -430,7 +438,7 @@ Public Class LORRETORChallan
 
             ' PaymentDate 01/01/1900 marks an unpaid slip. 0 returns unpaid slips, 1 paid ones, 2
             ' adds no payment filter, and 3 returns paid slips not yet in
-            ' LORRETOR_ReconciliationChallan.
+            ' BPPMC_ReconciliationChallan.
             Select Case miPaymentDue
 
                 Case 0   'View Challan Which Has NOT Been Paid Yet
@@ -441,7 +449,7 @@ Public Class LORRETORChallan
                 Case 2  'View Challan which is  entered considering all the client data to be for Previous Year.
 
                 Case 3 'View Challan for which the entries are done for previous year and the challan which are paid and entered in TR-5.   
-                    lsSql = lsSql & " AND CONVERT(datetime,PaymentDate) <>  '01/01/1900' AND LORRETOR_TemplateChallan.ChallanId NOT IN (Select ChallanId from LORRETOR_ReconciliationChallan) "
+                    lsSql = lsSql & " AND CONVERT(datetime,PaymentDate) <>  '01/01/1900' AND BPPMC_TemplateChallan.ChallanId NOT IN (Select ChallanId from BPPMC_ReconciliationChallan) "
             End Select
 
             If Not psDeptType = "ALL" Then
@@ -473,6 +481,7 @@ Public Class LORRETORChallan
             End If
 
             loDataSet = GetData(lsSql, "", Nothing, "DataSource")
+            pvCount = loDataSet.Tables(0).Rows.Count
 
             ' Only the first matching row is loaded into this object, and the rest are ignored. An
             ' empty result throws here, and the exception is logged with no fields changed.

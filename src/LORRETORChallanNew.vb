@@ -360,7 +360,7 @@ Public Class LORRETORChallanNew
                 Case 2
                 Case 3 ' un reco
                     sSQL = sSQL & " AND CONVERT(datetime, " & "PaymentDate" & ") <> '01/01/1900' " & _
-                        "AND LORRETOR_TemplateChallan.ChallanId NOT IN (Select ChallanId from LORRETOR_ReconciliationChallan) "
+                        "AND BPPMC_TemplateChallan.ChallanId NOT IN (Select ChallanId from BPPMC_ReconciliationChallan) "
             End Select
 
             If Not psDeptType = "ALL" Then
@@ -435,7 +435,7 @@ Public Class LORRETORChallanNew
             End If
 
             'Build the update query using all the properties. 
-            sUpdSQL = "UPDATE LORRETOR_TemplateChallan SET "
+            sUpdSQL = "UPDATE BPPMC_TemplateChallan SET "
 
             sUpdSQL = sUpdSQL & " ChallanId =  " & CStr(mlChallanId) & _
                 ", ProposalID =  " & CStr(mlPropId) & _

@@ -197,7 +197,7 @@ Public Class LORRETORReconChallan
         Dim lsSQL As String
         Dim lyDataRow As DataRow
         lsSQL = "SELECT  [Sr.No], ChallanId, ProposalID, ChallanNo, PaymentMode, " & vbCrLf & " DraftChqNo, BankName, BranchName, ChallanAmount, PaymentDate, " & vbCrLf & " ReconcileDate, DeptType"
-        lsSQL &= " FROM LORRETOR_ReconciliationChallan WHERE " & GetReconcilitionChallanSQLCondition(plFlag, pvFlagValue)
+        lsSQL &= " FROM BPPMC_ReconciliationChallan WHERE " & GetReconcilitionChallanSQLCondition(plFlag, pvFlagValue)
         Dim lyDataset As DataSet = GetData(lsSQL, "", Nothing, "DataSource")
 
         ' With no rows, Rows(0) below throws, and with no Try here the exception reaches the
@@ -206,7 +206,7 @@ Public Class LORRETORReconChallan
             Dim lyReconChallans() As LORRETORReconChallan
             i = 0
             For Each lyDataRow In lyDataset.Tables(0).Rows
-                ReDim Preserve lyReconChallans(i + 1)
+                ReDim Preserve lyReconChallans(i)
                 lyReconChallans(i) = New LORRETORReconChallan()
                 With lyReconChallans(i)
                     ' Every column must be non-null, because a DBNull cannot be converted to these
