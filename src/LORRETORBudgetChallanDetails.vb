@@ -79,19 +79,23 @@ Public Class LORRETORBudgetChallanDetails
 
 
     ''' <summary>
-    ''' Loads the first matching row into this object, and the function itself returns nothing. If
-    ''' no row matches, Rows(0) throws, the error is logged and the fields keep their earlier
-    ''' values.
+    ''' Loads the first matching row into this object and returns this object. piValueID comes
+    ''' back as the ValueID of the row found, or 0 when no row matches; the fields then keep their
+    ''' earlier values.
     ''' </summary>
-    Public Function GetBudgetChallanDetails(ByVal plFlag As Long, ByVal ParamArray pvFlagValue() As Object)
+    Public Function GetBudgetChallanDetails(ByVal plFlag As Long, ByRef piValueID As Integer, ByVal ParamArray pvFlagValue() As Object) As LORRETORBudgetChallanDetails
         Dim lstrSQL As String
         Dim lDataSet As DataSet
+        piValueID = 0
+        GetBudgetChallanDetails = Me
         Try
             lstrSQL = " SELECT ValueID, ChallanID, BudgetID, Amount "
             lstrSQL = lstrSQL & " From BPPMC_ChallanBudgetDetails WHERE " & _
                       GetBudgetChallanDetailsSQLCondition(plFlag, pvFlagValue)
             lDataSet = GetData(lstrSQL, "", Nothing, "DataSource")
+            If lDataSet.Tables(0).Rows.Count = 0 Then Exit Function
             Ini_BudgetChallanDetails(lDataSet.Tables(0).Rows(0))
+            piValueID = Me.mlValueID
         Catch ex As Exception
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "LORRETORBudgetChallanDetails", "GetBudgetChallanDetails", ex.Message)
         Finally
@@ -104,7 +108,7 @@ Public Class LORRETORBudgetChallanDetails
 
 
     ''' <summary>
-    ''' Flag 1 reads ValueID, ChallanID and Amount from the first three values, in that order. Only
+    ''' Flag 1 reads ValueID and ChallanID from the first two values, in that order. Only
     ''' flag 1 is handled, and any other flag returns Nothing.
     ''' </summary>
     Private Function GetBudgetChallanDetailsSQLCondition(ByVal plFlag As Long, ByVal pvFlagValue As Object) As String
@@ -113,8 +117,7 @@ Public Class LORRETORBudgetChallanDetails
             Case 1
                 GetBudgetChallanDetailsSQLCondition = _
                 " ValueID  = " & CLng(pvFlagValue(0)) & _
-                    " AND ChallanID = " & CLng(pvFlagValue(1)) & _
-                    " AND Amount = " & CDbl(pvFlagValue(2))
+                    " AND ChallanID = " & CLng(pvFlagValue(1))
         End Select
     End Function
 

@@ -519,7 +519,8 @@ Public Class LORRETORChallanDetails
     ''' to BudgetCode, together with the head name and the type, and the row's Id comes back in
     ''' piId. With retID 1, it starts from piId and returns BudgetCode and BudgetHead. So budget
     ''' lines store master Ids, while head strings carry budget codes. When no row matches it
-    ''' returns -1 and leaves the ByRef arguments as they were. A match assigns no return value.
+    ''' returns -1 and sets the ByRef result (piId, or BudgetCode and BudgetHead) to 0 and "", so a
+    ''' caller's earlier result does not carry over. A match assigns no return value.
     ''' </summary>
     Friend Function GetBudgetCode(Optional ByRef piBudgetCode As Integer = 0, Optional ByRef psBudgetHead As String = "", Optional ByRef piId As Integer = 0, Optional ByVal psType As String = "", Optional ByVal retID As Int32 = 0)
         Dim lsSql As String
@@ -534,6 +535,7 @@ Public Class LORRETORChallanDetails
                 If lrsData.Tables(0).Rows.Count > 0 Then
                     piId = lrsData.Tables(0).Rows(0).Item("Id")
                 Else
+                    piId = 0
                     GetBudgetCode = -1
                 End If
             Case 1
@@ -543,6 +545,7 @@ Public Class LORRETORChallanDetails
                     piBudgetCode = lrsData.Tables(0).Rows(0).Item("BudgetCode")
                     psBudgetHead = lrsData.Tables(0).Rows(0).Item("BudgetHead")
                 Else
+                    piBudgetCode = 0 : psBudgetHead = ""
                     GetBudgetCode = -1
                 End If
         End Select
