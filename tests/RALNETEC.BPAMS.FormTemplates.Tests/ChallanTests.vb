@@ -4,14 +4,13 @@ Public Class ChallanTests
     Private Shared mbSeeded As Boolean
     Private moFound As LORRETORChallan
 
-    ''' <summary>Budget heads of type R (Id, head, code) and challan ids from 5001 on, once a run.</summary>
+    ''' <summary>Budget heads of type R (Id, head, code), once a run.</summary>
     Public Sub New()
         If mbSeeded Then Exit Sub
         mbSeeded = True
         For Each oHead As Object() In {New Object() {5101, "Fee A", 9101}, New Object() {5102, "Fee B", 9102}, New Object() {5103, "Rada", 9103}}
             Sql("INSERT INTO LORRETOR_BudgetMaster (Id, BudgetHead, BudgetCode, Type, Description) VALUES (@i, @h, @c, 'R', @h)", "@i", oHead(0), "@h", oHead(1), "@c", oHead(2))
         Next
-        Sql("INSERT INTO ClassIdentity (TableName, Id) VALUES (@t, 5000)", "@t", "BPPMC_TemplateChallan")
     End Sub
 
     Private Shared Function Sql(ByVal psSql As String, ByVal ParamArray pvPairs() As Object) As DataTable
@@ -41,14 +40,13 @@ Public Class ChallanTests
             .ChallanDate = pdtDate, .PaymentDate = pdtPaid, .CreatedOnDate = pdtDate, .LastModifiedDate = pdtDate, .DepartmentType = psDept,
             .Owner = "R. Shah", .TotalChallanAmount = 640, .PaymentMode = "Cash"}
         If poFees IsNot Nothing Then oSlip.ChallanDetails = poFees
-        Assert.True(oSlip.CreateLORRETORChallan() > 5000)
+        Assert.True(oSlip.CreateLORRETORChallan() > 0)
         Return oSlip
     End Function
 
     ''' <summary>
-    ''' How many slips GetLORRETORChallan finds; the one it loads is kept in moFound. Late bound, as
-    ''' its SortOrder parameter comes from System.Windows.Forms, which this project does not reference
-    ''' (1 ascending, 2 descending).
+    ''' How many slips GetLORRETORChallan finds; the one it loads is kept in moFound. piSortBy is a
+    ''' System.Windows.Forms.SortOrder (1 ascending, 2 descending).
     ''' </summary>
     Private Function Find(ByVal plProposalID As Long, ByVal psType As String, ByVal piPaymentDue As Integer,
                           Optional ByVal pdtFrom As Date = #1/1/1900#, Optional ByVal pdtTo As Date = #1/1/1900#,
@@ -56,8 +54,7 @@ Public Class ChallanTests
                           Optional ByVal psSortOn As String = "", Optional ByVal piSortBy As Integer = 1) As Long
         Dim lCount As Long = -1
         moFound = New LORRETORChallan
-        Dim oFinder As Object = moFound
-        oFinder.GetLORRETORChallan(0, 0, lCount, plProposalID, psType, psNo, pdtFrom, pdtTo, piPaymentDue, psDept, psSortOn, piSortBy)
+        moFound.GetLORRETORChallan(0, 0, lCount, plProposalID, psType, psNo, pdtFrom, pdtTo, piPaymentDue, psDept, psSortOn, piSortBy)
         Return lCount
     End Function
 
@@ -163,7 +160,7 @@ Public Class ChallanTests
         Dim oNew As New LORRETORChallanNew With {.ProposalId = 5006, .ChallanType = "GNC", .ChallanNo = "G/1", .Challandate = #3/2/2026#,
             .CreatedOn = #3/2/2026#, .LastModified = #3/2/2026#, .PaymentDate = #1/1/1900#, .DeptType = "BP", .TotalChallanAmount = 900}
         Dim lID As Long = oNew.CreateLORRETORChallan()
-        Assert.True(lID > 5000)
+        Assert.True(lID > 0)
         Assert.Equal(1, Find(5006, "GNC", 0))
         Assert.Equal(lID, moFound.ChallanID)
         Assert.Equal(900, moFound.TotalChallanAmount)

@@ -1,16 +1,7 @@
 <Collection("Database")>
 Public Class ProposalTests
 
-    ' The stub runs GetNextId's DECLARE/SET batch wrongly (it puts the value of @aiMinCnt in place of the
-    ' SET target too), so a counter's first call fails there; the tests give their counters a row first.
-    Private Shared Sub SeedCounter(ByVal psTable As String, ByVal plId As Long)
-        RALNETEC.DataAccess.GetData("INSERT INTO ClassIdentity (ClsId, TableName, Id) SELECT (SELECT IFNULL(MIN(ClsId), 0) - 1 " &
-            "FROM ClassIdentity), @t, @i WHERE NOT EXISTS (SELECT 1 FROM ClassIdentity WHERE TableName = @t)", "",
-            New Dictionary(Of String, Object) From {{"@t", psTable}, {"@i", plId}})
-    End Sub
-
     Private Shared Function NewProposal(ByVal plDocId As Long) As LORRETORProposal
-        SeedCounter("BPPMC_TemplateProposals", 0)
         Return New LORRETORProposal With {.DocId = plDocId, .Title = "Bungalow", .OwnerFName = "Asha", .SurveyNo = "12/3",
             .PlotArea = 250.5, .RevNo = 2, .InwardDate = #2/3/2026#, .ApprovalDate = #3/4/2026#}
     End Function
@@ -138,20 +129,11 @@ Public Class ProposalTests
     End Sub
 
     <Fact>
-    Public Sub GetNextIdCountsOnFromTheStoredIdOfItsOwnTable()
-        SeedCounter("TestCounter4A", 41)
-        SeedCounter("TestCounter4B", 7)
-        Assert.Equal(42L, LORRETORProposal.GetNextId("TestCounter4A"))
-        Assert.Equal(43L, LORRETORProposal.GetNextId("TestCounter4A"))
-        Assert.Equal(8L, LORRETORProposal.GetNextId("TestCounter4B"))
-        Assert.Equal(44L, LORRETORProposal.GetNextId("TestCounter4A"))
-    End Sub
-
-    <Fact(Skip:="The stub runs the first call's DECLARE/SET batch wrongly (see SeedCounter); unskip once it is mended")>
-    Public Sub GetNextIdStartsEachNewTableAtOne()
+    Public Sub GetNextIdStartsEachNewTableAtOneAndCountsOn()
         Assert.Equal(1L, LORRETORProposal.GetNextId("TestCounter4C"))
         Assert.Equal(1L, LORRETORProposal.GetNextId("TestCounter4D"))
         Assert.Equal(2L, LORRETORProposal.GetNextId("TestCounter4C"))
+        Assert.Equal(3L, LORRETORProposal.GetNextId("TestCounter4C"))
     End Sub
 
     <Fact>
