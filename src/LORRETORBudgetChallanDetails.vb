@@ -80,8 +80,8 @@ Public Class LORRETORBudgetChallanDetails
 
     ''' <summary>
     ''' Loads the first matching row into this object and returns this object. piValueID comes
-    ''' back as the ValueID of the row found, or 0 when no row matches; the fields then keep their
-    ''' earlier values.
+    ''' back as the ValueID of the row found. If no row matches, Rows(0) throws, the error is
+    ''' logged, piValueID comes back 0 and the fields keep their earlier values.
     ''' </summary>
     Public Function GetBudgetChallanDetails(ByVal plFlag As Long, ByRef piValueID As Integer, ByVal ParamArray pvFlagValue() As Object) As LORRETORBudgetChallanDetails
         Dim lstrSQL As String
@@ -93,7 +93,6 @@ Public Class LORRETORBudgetChallanDetails
             lstrSQL = lstrSQL & " From BPPMC_ChallanBudgetDetails WHERE " & _
                       GetBudgetChallanDetailsSQLCondition(plFlag, pvFlagValue)
             lDataSet = GetData(lstrSQL, "", Nothing, "DataSource")
-            If lDataSet.Tables(0).Rows.Count = 0 Then Exit Function
             Ini_BudgetChallanDetails(lDataSet.Tables(0).Rows(0))
             piValueID = Me.mlValueID
         Catch ex As Exception
