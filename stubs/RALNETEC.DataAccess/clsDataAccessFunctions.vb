@@ -82,7 +82,6 @@ Public Module clsDataAccessFunctions
 
     Private Function GetConnection(ByVal psDataSource As String) As SqliteConnection
         Dim sConnection As String = ConfigurationManager.AppSettings(psDataSource)
-        If sConnection Is Nothing Then Throw New ConfigurationErrorsException("No appSettings entry for the data source " & psDataSource)
         If Not moConnections.ContainsKey(sConnection) Then
             Dim oConnection As New SqliteConnection(sConnection)
             oConnection.Open()
