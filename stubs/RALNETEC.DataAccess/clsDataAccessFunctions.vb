@@ -22,12 +22,13 @@ Public Module clsDataAccessFunctions
 
     Public Function GetData(ByVal psSql As String, Optional ByVal psTable As String = "", Optional ByVal poParameters As Dictionary(Of String, Object) = Nothing, Optional ByVal psDataSource As String = "DataSource") As DataSet
         Dim oDataSet As New DataSet
+        Dim sTable As String = IIf(psTable = "", "Table", psTable)
         Using oCommand As SqliteCommand = MakeCommand(psSql, poParameters, psDataSource)
             Using oAdapter As New SqliteDataAdapter(oCommand)
-                oAdapter.Fill(oDataSet, IIf(psTable = "", "Table", psTable))
+                oAdapter.Fill(oDataSet, sTable)
             End Using
         End Using
-        If oDataSet.Tables.Count = 0 Then oDataSet.Tables.Add(IIf(psTable = "", "Table", psTable))
+        If oDataSet.Tables.Count = 0 Then oDataSet.Tables.Add(sTable)
         Return oDataSet
     End Function
 
@@ -41,9 +42,7 @@ Public Module clsDataAccessFunctions
     ''' <summary>Runs the INSERT and returns the new row's id.</summary>
     Public Function AddData(ByVal psSql As String, Optional ByVal psTable As String = "", Optional ByVal psDataSource As String = "DataSource") As Long
         Execute(psSql, psDataSource)
-        Using oCommand As SqliteCommand = MakeCommand("SELECT last_insert_rowid()", Nothing, psDataSource)
-            Return CLng(oCommand.ExecuteScalar())
-        End Using
+        Return CLng(GetValue("SELECT last_insert_rowid()", psDataSource))
     End Function
 
     ''' <summary>Returns the number of rows affected.</summary>
