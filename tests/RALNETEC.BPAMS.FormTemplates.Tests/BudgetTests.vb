@@ -21,11 +21,11 @@ Public Class BudgetTests
 
     <Fact>
     Public Sub BudgetLineIsSavedReadBackAndChanged()
-        Dim oLine As New LORRETORBudgetChallanDetailsNew With {.ChallanID = 6001, .BudgetID = 6010, .Amount = 150.5}
+        Dim oLine As New LORRETORBudgetChallanDetailsNew With {.ChallanID = 6001, .BudgetID = 6010, .Amount = 150.35}
         Assert.Equal(6001L, oLine.CreateBudgetDetails())
         Dim oRead As New LORRETORBudgetChallanDetailsNew
         oRead.GetBudgetDetails(1, 0, 6010, 6001)
-        Assert.Equal(150.5, oRead.Amount)
+        Assert.Equal(150.35, oRead.Amount)
 
         oRead.Amount = 175
         oRead.UpdateBudgetDetails()
@@ -80,14 +80,14 @@ Public Class BudgetTests
 
     <Fact>
     Public Sub CalreraBudgetLineIsSavedLoadedListedAndDeleted()
-        Dim oLine As New CALRERABudgetChallanDetails With {.ChallanId = 6101, .BudgetID = 6001, .Amount = 500, .Area = 12.5}
+        Dim oLine As New CALRERABudgetChallanDetails With {.ChallanId = 6101, .BudgetID = 6001, .Amount = 500.35, .Area = 12.35}
         oLine.Save()
         Assert.Equal(6101L, oLine.ChallanId)
         Call New CALRERABudgetChallanDetails With {.ChallanId = 6101, .BudgetID = 6002, .Amount = 300, .Area = 4}.Save()
         Dim oRead As New CALRERABudgetChallanDetails
         oRead.GetByID(6101, 6001)
-        Assert.Equal(500.0, oRead.Amount)
-        Assert.Equal(12.5, oRead.Area)
+        Assert.Equal(500.35, oRead.Amount)
+        Assert.Equal(12.35, oRead.Area)
 
         Dim oList As New CALRERABudgetChallanDetails
         oList.GetAllChallans(6101, 6002)

@@ -3,35 +3,35 @@ Public Class CertificateTemplatesTests
 
     <Fact>
     Public Sub AllotmentLetterIsSavedReadBackAndChanged()
-        Dim lID As Long = New NTAllotmentLetter With {.ProposalID = 8001, .NameOfSociety = "Sai CHS", .AllotmentDate = #3/4/2026#, .Address = "Plot 4", .AllotmentArea = 120.5, .PersonToAllot = "R. Patil", .ConditionInLetter = "No sale", .AllotmentLetterRemarks = "Given"}.Save()
+        Dim lID As Long = New NTAllotmentLetter With {.ProposalID = 8001, .NameOfSociety = "Sai CHS", .AllotmentDate = #3/4/2026#, .Address = "Plot 4", .AllotmentArea = 120.55, .PersonToAllot = "R. Patil", .ConditionInLetter = "No sale", .AllotmentLetterRemarks = "Given"}.Save()
         Assert.True(lID > 0)
         Dim oRead As NTAllotmentLetter = New NTAllotmentLetter().GetNTAllotmentLetterByID(8001, lID)
         Assert.Equal({lID, 8001L}, {oRead.AllotmentLetterID, oRead.ProposalID})
         Assert.Equal({"Sai CHS", "Plot 4", "R. Patil", "No sale", "Given"}, {oRead.NameOfSociety, oRead.Address, oRead.PersonToAllot, oRead.ConditionInLetter, oRead.AllotmentLetterRemarks})
         Assert.Equal(#3/4/2026#, oRead.AllotmentDate)
-        Assert.Equal(120.5, oRead.AllotmentArea)
+        Assert.Equal(120.55, oRead.AllotmentArea)
 
-        oRead.AllotmentArea = 99.25
+        oRead.AllotmentArea = 99.35
         oRead.AllotmentDate = #12/31/2026#
         oRead.Save()
         oRead = New NTAllotmentLetter().GetNTAllotmentLetterByID(8001, lID)
-        Assert.Equal(99.25, oRead.AllotmentArea)
+        Assert.Equal(99.35, oRead.AllotmentArea)
         Assert.Equal(#12/31/2026#, oRead.AllotmentDate)
     End Sub
 
     <Fact>
     Public Sub WaterYieldReportIsSavedReadBackAndChanged()
-        Dim lID As Long = New NTWaterYieldReport With {.ProposalID = 8002, .CompanyName = "Aqua Labs", .YieldDate = #5/6/2026#, .YieldQuantity = 2500.75, .YieldMethod = "Pump test", .YieldRemarks = "Enough"}.Save()
+        Dim lID As Long = New NTWaterYieldReport With {.ProposalID = 8002, .CompanyName = "Aqua Labs", .YieldDate = #5/6/2026#, .YieldQuantity = 2500.45, .YieldMethod = "Pump test", .YieldRemarks = "Enough"}.Save()
         Assert.True(lID > 0)
         Dim oRead As NTWaterYieldReport = New NTWaterYieldReport().GetNTWaterYieldReportByID(8002, lID)
         Assert.Equal({lID, 8002L}, {oRead.ReportID, oRead.ProposalID})
         Assert.Equal({"Aqua Labs", "Pump test", "Enough"}, {oRead.CompanyName, oRead.YieldMethod, oRead.YieldRemarks})
         Assert.Equal(#5/6/2026#, oRead.YieldDate)
-        Assert.Equal(2500.75, oRead.YieldQuantity)
+        Assert.Equal(2500.45, oRead.YieldQuantity)
 
-        oRead.YieldQuantity = 1800.5
+        oRead.YieldQuantity = 1800.55
         oRead.Save()
-        Assert.Equal(1800.5, New NTWaterYieldReport().GetNTWaterYieldReportByID(8002, lID).YieldQuantity)
+        Assert.Equal(1800.55, New NTWaterYieldReport().GetNTWaterYieldReportByID(8002, lID).YieldQuantity)
     End Sub
 
     <Fact>
@@ -51,20 +51,20 @@ Public Class CertificateTemplatesTests
 
     <Fact>
     Public Sub NAOrderIsSavedReadBackAndChangedWithUnsetTextBlank()
-        Dim lID As Long = New NTNAOrder With {.ProposalID = 8004, .NAOrderNO = "NA/12", .NAOrderDate = #9/10/2026#, .LandArea = 1000.5, .ResiArea = 600.25, .CommercailArea = 400.25}.Save()
+        Dim lID As Long = New NTNAOrder With {.ProposalID = 8004, .NAOrderNO = "NA/12", .NAOrderDate = #9/10/2026#, .LandArea = 1000.55, .ResiArea = 600.35, .CommercailArea = 400.35}.Save()
         Assert.True(lID > 0)
         Dim oRead As NTNAOrder = New NTNAOrder().GetNAOrderByID(8004, lID)
         Assert.Equal({lID, 8004L}, {oRead.NAOrderID, oRead.ProposalID})
         Assert.Equal({"NA/12", "", ""}, {oRead.NAOrderNO, oRead.AreaForNAOrder, oRead.NAOrderRemarks})
         Assert.Equal(#9/10/2026#, oRead.NAOrderDate)
-        Assert.Equal({1000.5, 600.25, 400.25}, {oRead.LandArea, oRead.ResiArea, oRead.CommercailArea})
+        Assert.Equal({1000.55, 600.35, 400.35}, {oRead.LandArea, oRead.ResiArea, oRead.CommercailArea})
 
         oRead.NAOrderRemarks = "Conditions apply"
-        oRead.ResiArea = 700.5
+        oRead.ResiArea = 700.55
         oRead.Save()
         oRead = New NTNAOrder().GetNAOrderByID(8004, lID)
         Assert.Equal("Conditions apply", oRead.NAOrderRemarks)
-        Assert.Equal(700.5, oRead.ResiArea)
+        Assert.Equal(700.55, oRead.ResiArea)
     End Sub
 
     <Fact>
@@ -83,12 +83,12 @@ Public Class CertificateTemplatesTests
 
     <Fact>
     Public Sub DevelopmentAgreementIsSavedReadBackAndChangedWithUnsetTextBlank()
-        Dim lID As Long = New NTDevelopmentAgreement With {.ProposalID = 8006, .IsAgrreementReg = 1, .AreaMentioned = 450.5, .NameOfDeveloper = "Shree Builders"}.Save()
+        Dim lID As Long = New NTDevelopmentAgreement With {.ProposalID = 8006, .IsAgrreementReg = 1, .AreaMentioned = 450.55, .NameOfDeveloper = "Shree Builders"}.Save()
         Assert.True(lID > 0)
         Dim oRead As NTDevelopmentAgreement = New NTDevelopmentAgreement().GetNTDevelopmentAgreementByID(8006, lID)
         Assert.Equal({lID, 8006L}, {oRead.DevAgreementID, oRead.ProposalID})
         Assert.Equal(1, oRead.IsAgrreementReg)
-        Assert.Equal(450.5, oRead.AreaMentioned)
+        Assert.Equal(450.55, oRead.AreaMentioned)
         Assert.Equal({"Shree Builders", "", ""}, {oRead.NameOfDeveloper, oRead.AddressOfDeveloper, oRead.DevlopmentAgreementRemarks})
 
         oRead.IsAgrreementReg = 0

@@ -38,7 +38,7 @@ Public Class ChallanTests
     Private Shared Function NewSlip(ByVal plProposalID As Long, ByVal psType As String, ByVal pdtDate As Date, ByVal pdtPaid As Date, Optional ByVal poFees As LORRETORChallanDetails = Nothing, Optional ByVal psDept As String = "BP") As LORRETORChallan
         Dim oSlip As New LORRETORChallan With {.ProposalID = plProposalID, .ChallanType = psType, .ChallanNo = psType & "/" & plProposalID,
             .ChallanDate = pdtDate, .PaymentDate = pdtPaid, .CreatedOnDate = pdtDate, .LastModifiedDate = pdtDate, .DepartmentType = psDept,
-            .Owner = "R. Shah", .TotalChallanAmount = 640, .PaymentMode = "Cash"}
+            .Owner = "R. Shah", .TotalChallanAmount = 640.35, .PaymentMode = "Cash"}
         If poFees IsNot Nothing Then oSlip.ChallanDetails = poFees
         Assert.True(oSlip.CreateLORRETORChallan() > 0)
         Return oSlip
@@ -60,22 +60,22 @@ Public Class ChallanTests
 
     <Fact>
     Public Sub SlipIsIssuedWithItsFeeSet()
-        Dim oFees As New LORRETORChallanDetails With {.ScrutinyCharges = 500, .DevelopmentCharges = 60, .ChargesHead1 = "9101@@Fee A", .Amount1 = 40, .RadaRodaComboHead = "9103@@Rada", .RadaRodaComboCharges = 40}
+        Dim oFees As New LORRETORChallanDetails With {.ScrutinyCharges = 500.35, .DevelopmentCharges = 60, .ChargesHead1 = "9101@@Fee A", .Amount1 = 40.45, .RadaRodaComboHead = "9103@@Rada", .RadaRodaComboCharges = 40}
         Dim oSlip As LORRETORChallan = NewSlip(5001, "NC", #3/1/2026#, #1/1/1900#, oFees)
 
         Assert.Equal(1, Find(5001, "NC", 0))
         Assert.Equal(oSlip.ChallanID, moFound.ChallanID)
         Assert.Equal("NC/5001", moFound.ChallanNo)
         Assert.Equal("R. Shah", moFound.Owner)
-        Assert.Equal(640, moFound.TotalChallanAmount)
+        Assert.Equal(640.35, moFound.TotalChallanAmount)
         Assert.Equal(#3/1/2026#, moFound.ChallanDate)
-        Assert.Equal("500,60,9103@@Rada", HeaderFees(oSlip.ChallanID))
+        Assert.Equal("500.35,60,9103@@Rada", HeaderFees(oSlip.ChallanID))
 
         Dim oRead As LORRETORChallanDetails = New LORRETORChallanDetails().GetChallanDetailsRecord(1, oSlip.ChallanID)
-        Assert.Equal(500, oRead.ScrutinyCharges)
+        Assert.Equal(500.35, oRead.ScrutinyCharges)
         Assert.Equal(60, oRead.DevelopmentCharges)
         Assert.Equal("9101@@Fee A", oRead.ChargesHead1)
-        Assert.Equal(40, oRead.Amount1)
+        Assert.Equal(40.45, oRead.Amount1)
         Assert.Equal("9103@@Rada", oRead.RadaRodaComboHead)
         Assert.Equal(40, oRead.RadaRodaComboCharges)
     End Sub
@@ -199,7 +199,7 @@ Public Class ChallanTests
     Public Sub ReconciliationIsRecordedReadAndChanged()
         For Each lChallan As Long In {5901, 5902}
             Dim oRecon As New LORRETORReconChallan With {.ChallanId = lChallan, .ProposalID = 5008, .ChallanNo = "R/" & lChallan, .PaymentMode = "Cash",
-                .DraftChqNo = "", .BankName = "State Bank", .BranchName = "Fort", .DeptType = "BP", .ChallanAmount = 300, .PaymentDate = #3/4/2026#, .ReconcileDate = #3/9/2026#}
+                .DraftChqNo = "", .BankName = "State Bank", .BranchName = "Fort", .DeptType = "BP", .ChallanAmount = 300.35, .PaymentDate = #3/4/2026#, .ReconcileDate = #3/9/2026#}
             Assert.Equal(lChallan, oRecon.CreateReconciliationChallan())
         Next
 
@@ -219,7 +219,7 @@ Public Class ChallanTests
         Dim oRead As LORRETORReconChallan = New LORRETORReconChallan().GetReconciliationChallanRecord(1, 5008, 5901)
         Assert.Equal(#3/10/2026#, oRead.ReconcileDate)
         Assert.Equal(350, oRead.ChallanAmount)
-        Assert.Equal(300, CType(New LORRETORReconChallan().GetReconciliationChallanRecord(1, 5008, 5902), LORRETORReconChallan).ChallanAmount)
+        Assert.Equal(300.35, CType(New LORRETORReconChallan().GetReconciliationChallanRecord(1, 5008, 5902), LORRETORReconChallan).ChallanAmount)
     End Sub
 
 End Class

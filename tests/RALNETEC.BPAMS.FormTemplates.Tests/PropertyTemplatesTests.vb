@@ -18,18 +18,18 @@ Public Class PropertyTemplatesTests
         Assert.Equal(3, oRead.CardCount)
         Assert.Equal("Three cards", oRead.CardRemarks)
 
-        Assert.True(oRead.CreateNTPropertyCardDetails(7501, 1, "S/12", "SH/4", #5/6/2025#, 2, 1250.5, "Equal", 1, 1, 1, 1) > 0)
-        Assert.True(oRead.CreateNTPropertyCardOwnershipDetails(7501, "Asha Rao", 1, 625.25, "G1", "Signed", "None", "Person", 1) > 0)
+        Assert.True(oRead.CreateNTPropertyCardDetails(7501, 1, "S/12", "SH/4", #5/6/2025#, 2, 1250.55, "Equal", 1, 1, 1, 1) > 0)
+        Assert.True(oRead.CreateNTPropertyCardOwnershipDetails(7501, "Asha Rao", 1, 625.35, "G1", "Signed", "None", "Person", 1) > 0)
         Assert.True(oRead.CreateNTPropertyCardAttornyGroupDetails(7501, "Ravi Shah", "G1", 1, 0) > 0)
-        Assert.True(oRead.CreateNTPropertyCardAttornyDetails(7501, "Ravi Shah", "Asha Rao", 625.25, "R/9", 1) > 0)
+        Assert.True(oRead.CreateNTPropertyCardAttornyDetails(7501, "Ravi Shah", "Asha Rao", 625.35, "R/9", 1) > 0)
 
         Dim oRow As DataRow = oRead.GetNTPropertyCardDetailsByID(lID, 7501, 1).Rows(0)
         Assert.Equal("S/12", oRow("SurveyNo"))
         Assert.Equal(#5/6/2025#, oRow("CardDate"))
-        Assert.Equal(1250.5, oRow("CumulativeArea"))
+        Assert.Equal(1250.55, CDbl(oRow("CumulativeArea")))
         oRow = oRead.GetNTPropertyCardOwnershipDetailsByID(lID, 7501).Rows(0)
         Assert.Equal("Asha Rao", oRow("OwnerName"))
-        Assert.Equal(625.25, oRow("IndivisualArea"))
+        Assert.Equal(625.35, CDbl(oRow("IndivisualArea")))
         Assert.Equal("Person", oRow("OwnerType"))
         oRow = oRead.GetNTPropertyCardAttornyGroupDetailsByID(lID, 7501).Rows(0)
         Assert.Equal("G1", oRow("GroupNo"))
@@ -83,13 +83,13 @@ Public Class PropertyTemplatesTests
         oRead.Save()
         Assert.Equal(1, New NTExtract().GetNTExtractHeadByID(7511, lID).UtaraCount)
 
-        Assert.True(oRead.CreateNTExtractDetails(7511, 1, "S/3", "H/1", #2/3/2024#, "Class I", 1, 410.75, "Whole", 1, 1, 1) > 0)
+        Assert.True(oRead.CreateNTExtractDetails(7511, 1, "S/3", "H/1", #2/3/2024#, "Class I", 1, 410.45, "Whole", 1, 1, 1) > 0)
         Assert.True(oRead.CreateNTExtractDetails(7511, 2, "S/4", "H/2", #2/4/2024#, "Class I", 1, 90, "Whole", 0, 0, 1) > 0)
-        Assert.True(oRead.CreateNTExtractOwnershipDetails(7511, "Meena Patil", 1, 410.75, "G2", "Signed", "Loan", 1) > 0)
+        Assert.True(oRead.CreateNTExtractOwnershipDetails(7511, "Meena Patil", 1, 410.45, "G2", "Signed", "Loan", 1) > 0)
         Assert.True(oRead.CreateNTExtractAttornyGroupDetails(7511, "Kiran Joshi", "G2", 1, 1) > 0)
-        Assert.True(oRead.CreateNTExtractAttornyDetails(7511, "Kiran Joshi", "Meena Patil", 410.75, "R/5", 1) > 0)
+        Assert.True(oRead.CreateNTExtractAttornyDetails(7511, "Kiran Joshi", "Meena Patil", 410.45, "R/5", 1) > 0)
 
-        oRead.UpdateNTExtractDetails(7511, 2, "S/4A", "H/2", #3/4/2024#, "Class II", 2, 95.5, "Half", 1, 1, 0)
+        oRead.UpdateNTExtractDetails(7511, 2, "S/4A", "H/2", #3/4/2024#, "Class II", 2, 95.55, "Half", 1, 1, 0)
         Dim oLines As DataTable = oRead.GetNTExtractDetailsByID(lID, 7511)
         oLines.DefaultView.Sort = "UtaraNo"
         Assert.Equal(2, oLines.Rows.Count)
@@ -97,7 +97,7 @@ Public Class PropertyTemplatesTests
         Assert.Equal(#2/3/2024#, oLines.DefaultView(0)("UtaraDate"))
         Assert.Equal("S/4A", oLines.DefaultView(1)("SurveyNo"))
         Assert.Equal(#3/4/2024#, oLines.DefaultView(1)("UtaraDate"))
-        Assert.Equal(95.5, oLines.DefaultView(1)("UtaraArea"))
+        Assert.Equal(95.55, CDbl(oLines.DefaultView(1)("UtaraArea")))
 
         oRead.UpdateNTExtractOwnershipDetails(7511, "Meena Patil", 0, 400, "G2", "Pending", "None", 1)
         oRead.UpdateNTExtractAttornyGroupDetails(7511, "Kiran Joshi", "G3", 0, 1)
@@ -112,26 +112,26 @@ Public Class PropertyTemplatesTests
 
     <Fact>
     Public Sub PlotAmalgamationAndSubdivisionAreSavedReadBackAndChanged()
-        Dim oAmalgamation As New NTPlotAmalgamation With {.ProposalID = 7521, .OutwardNo = "PA/1", .PlotArea = 812.5, .PlotAmalgamationDate = #7/8/2025#, .PlotAmalgamationRemarks = "Two plots"}
+        Dim oAmalgamation As New NTPlotAmalgamation With {.ProposalID = 7521, .OutwardNo = "PA/1", .PlotArea = 812.55, .PlotAmalgamationDate = #7/8/2025#, .PlotAmalgamationRemarks = "Two plots"}
         Dim lID As Long = oAmalgamation.Save()
         Assert.True(lID > 0)
         Dim oA As NTPlotAmalgamation = New NTPlotAmalgamation().GetNTPlotAmalgamationByID(7521, lID)
         Assert.Equal(lID, oA.PlotAmalgamationID)
         Assert.Equal("PA/1", oA.OutwardNo)
-        Assert.Equal(812.5, oA.PlotArea)
+        Assert.Equal(812.55, oA.PlotArea)
         Assert.Equal(#7/8/2025#, oA.PlotAmalgamationDate)
         Assert.Equal("Two plots", oA.PlotAmalgamationRemarks)
         oA.PlotAmalgamationDate = #7/9/2025#
         oA.Save()
         Assert.Equal(#7/9/2025#, New NTPlotAmalgamation().GetNTPlotAmalgamationByID(7521, lID).PlotAmalgamationDate)
 
-        Dim oSubdivision As New NTPlotSubdivision With {.ProposalID = 7522, .OutwardNo = "PS/1", .PlotArea = 300.25, .PlotSubdivisionDate = #9/10/2025#, .PlotSubdivisionRemarks = "Three parts"}
+        Dim oSubdivision As New NTPlotSubdivision With {.ProposalID = 7522, .OutwardNo = "PS/1", .PlotArea = 300.35, .PlotSubdivisionDate = #9/10/2025#, .PlotSubdivisionRemarks = "Three parts"}
         lID = oSubdivision.Save()
         Assert.True(lID > 0)
         Dim oS As NTPlotSubdivision = New NTPlotSubdivision().GetNTPlotSubdivisionByID(7522, lID)
         Assert.Equal(lID, oS.PlotSubdivisionID)
         Assert.Equal("PS/1", oS.OutwardNo)
-        Assert.Equal(300.25, oS.PlotArea)
+        Assert.Equal(300.35, oS.PlotArea)
         Assert.Equal(#9/10/2025#, oS.PlotSubdivisionDate)
         Assert.Equal("Three parts", oS.PlotSubdivisionRemarks)
         oS.PlotArea = 280
@@ -165,7 +165,7 @@ Public Class PropertyTemplatesTests
 
     <Fact>
     Public Sub BformIsSavedReadBackAndChanged()
-        Dim oBform As New NTBform With {.ProposalID = 7541, .BFormDate = #1/15/2026#, .FinalPlotNo = "FP/21", .FinalPlotArea = 515.5, .TownPlanScheme = "TPS III", .IsBetterMentReq = 1, .ChallanNo = "CH/3", .ChallanDate = #1/20/2026#, .BFormRemaks = "Paid"}
+        Dim oBform As New NTBform With {.ProposalID = 7541, .BFormDate = #1/15/2026#, .FinalPlotNo = "FP/21", .FinalPlotArea = 515.55, .TownPlanScheme = "TPS III", .IsBetterMentReq = 1, .ChallanNo = "CH/3", .ChallanDate = #1/20/2026#, .BFormRemaks = "Paid"}
         Dim lID As Long = oBform.Save()
         Assert.True(lID > 0)
 
@@ -174,7 +174,7 @@ Public Class PropertyTemplatesTests
         Assert.Equal("", oRead.OutWordNo)
         Assert.Equal(#1/15/2026#, oRead.BFormDate)
         Assert.Equal("FP/21", oRead.FinalPlotNo)
-        Assert.Equal(515.5, oRead.FinalPlotArea)
+        Assert.Equal(515.55, oRead.FinalPlotArea)
         Assert.Equal("TPS III", oRead.TownPlanScheme)
         Assert.Equal(1, oRead.IsBetterMentReq)
         Assert.Equal("CH/3", oRead.ChallanNo)

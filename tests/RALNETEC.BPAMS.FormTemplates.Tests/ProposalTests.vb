@@ -3,7 +3,7 @@ Public Class ProposalTests
 
     Private Shared Function NewProposal(ByVal plDocId As Long) As LORRETORProposal
         Return New LORRETORProposal With {.DocId = plDocId, .Title = "Bungalow", .OwnerFName = "Asha", .SurveyNo = "12/3",
-            .PlotArea = 250.5, .RevNo = 2, .InwardDate = #2/3/2026#, .ApprovalDate = #3/4/2026#}
+            .PlotArea = 1234.56, .ScrutinyFees = 2450.35, .RevNo = 2, .InwardDate = #2/3/2026#, .ApprovalDate = #3/4/2026#}
     End Function
 
     <Fact>
@@ -18,7 +18,8 @@ Public Class ProposalTests
         Assert.Equal(4001L, oRead.DocId)
         Assert.Equal("Bungalow", oRead.Title)
         Assert.Equal("12/3", oRead.SurveyNo)
-        Assert.Equal(250.5, oRead.PlotArea)
+        Assert.Equal(1234.56, oRead.PlotArea)
+        Assert.Equal(2450.35, oRead.ScrutinyFees)
         Assert.Equal(2, oRead.RevNo)
         Assert.Equal(#2/3/2026#, oRead.InwardDate)
         Assert.Equal(#3/4/2026#, oRead.ApprovalDate)
@@ -51,7 +52,7 @@ Public Class ProposalTests
     <Fact>
     Public Sub PlotDetailsAreSavedLoadedAndChanged()
         Dim oPlot As New LORRETORPlotDetails With {.ProposalID = 4010, .AreaZone = "Z1", .NoOfRccColumn = 12,
-            .LocationType = "Corner", .North = "Road", .North_Value = "9 m", .East_Value = "Plot 7", .IndexValue = 1.5, .ReadyRecValue = 32000}
+            .LocationType = "Corner", .North = "Road", .North_Value = "9 m", .East_Value = "Plot 7", .IndexValue = 1.55, .ReadyRecValue = 32000}
         Assert.Equal(4010L, CLng(oPlot.CreatePlotDetails()))
 
         Dim oRead As New LORRETORPlotDetails
@@ -63,7 +64,7 @@ Public Class ProposalTests
         Assert.Equal("Road", oRead.North)
         Assert.Equal("9 m", oRead.North_Value)
         Assert.Equal("Plot 7", oRead.East_Value)
-        Assert.Equal(1.5, oRead.IndexValue)
+        Assert.Equal(1.55, oRead.IndexValue)
         Assert.Equal(32000.0, oRead.ReadyRecValue)
 
         oRead.LocationType = "Inner"
@@ -80,7 +81,7 @@ Public Class ProposalTests
     Public Sub SanctionDetailsAreLoadedAndChanged()
         RALNETEC.DataAccess.GetData("INSERT INTO BPPMC_TemplateSanctions (ProposalID, CCNo, CCDate, CoverageArea, BuildingHeight, " &
             "ResidentialArea, NonResidentialArea, Tenaments, ProfOffices, Shops, Offices, Units, TotalArea) " &
-            "VALUES (@p, 'CC/1', @d, 120.5, 15, 300, 40, 6, 1, 2, 3, 12, 340)", "",
+            "VALUES (@p, 'CC/1', @d, 120.55, 15, 300, 40, 6, 1, 2, 3, 12, 340)", "",
             New Dictionary(Of String, Object) From {{"@p", 4020}, {"@d", #1/15/2026#}})
 
         Dim oSanction As New LORRETORSanctionDetails
@@ -88,19 +89,19 @@ Public Class ProposalTests
         Assert.Equal(4020L, oSanction.ProposalID)
         Assert.Equal("CC/1", oSanction.CCNo)
         Assert.Equal(#1/15/2026#, oSanction.CCDate)
-        Assert.Equal(120.5, oSanction.CoverageArea)
+        Assert.Equal(120.55, oSanction.CoverageArea)
         Assert.Equal(12.0, oSanction.Units)
         Assert.Equal(340.0, oSanction.TotalArea)
 
         oSanction.CCNo = "CC/1A"
         oSanction.CCDate = #2/20/2026#
-        oSanction.TotalArea = 355.25
+        oSanction.TotalArea = 355.35
         oSanction.UpdateSanctionDetails()
         Dim oRead As New LORRETORSanctionDetails
         oRead.GetSanctionDetailsRecord(1, 4020)
         Assert.Equal("CC/1A", oRead.CCNo)
         Assert.Equal(#2/20/2026#, oRead.CCDate)
-        Assert.Equal(355.25, oRead.TotalArea)
+        Assert.Equal(355.35, oRead.TotalArea)
         Assert.Equal(300.0, oRead.ResidentialArea)
     End Sub
 

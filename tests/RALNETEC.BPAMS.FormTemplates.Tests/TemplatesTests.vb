@@ -129,7 +129,7 @@ Public Class TemplatesTests
         Dim oLand As New NTLandAquisition With {.ProposalID = 7008, .OutwardNo = "LA/1", .AquisitionDate = #5/1/2026#,
             .IsAffectedRoadWidening = 1, .RoadWideningMap = 1, .RoadWideningOutwardNo = "RW/1", .RoadWideningOutwardDate = #5/2/2026#,
             .IsAffectedResrv = 1, .ReservationMap = 1, .ReservationOutwardNo = "RS/1", .ReservationOutwardDate = #5/3/2026#,
-            .IsAcquisitionInitiated = 1, .AquiredArea = 1234.5, .PurposeOfAquisition = "Road", .AquisitionProcedureDate = #5/4/2026#,
+            .IsAcquisitionInitiated = 1, .AquiredArea = 1234.56, .PurposeOfAquisition = "Road", .AquisitionProcedureDate = #5/4/2026#,
             .GBStandingResolutionNo = "GB/9", .ResolutionDate = #5/5/2026#, .PresentStage = "Award", .AwardNo = "AW/3",
             .CompensationGiven = "Yes", .PossesionOfLand = "Taken", .IsLORRETORNameAdded = 1, .LandAcqRemarks = "Done"}
         Dim lID As Long = oLand.Save()
@@ -145,16 +145,16 @@ Public Class TemplatesTests
                 {.AquisitionDate, .RoadWideningOutwardDate, .ReservationOutwardDate, .AquisitionProcedureDate, .ResolutionDate})
             Assert.Equal(New Byte() {1, 1, 1, 1, 1, 1},
                 {.IsAffectedRoadWidening, .RoadWideningMap, .IsAffectedResrv, .ReservationMap, .IsAcquisitionInitiated, .IsLORRETORNameAdded})
-            Assert.Equal(1234.5, .AquiredArea)
+            Assert.Equal(1234.56, .AquiredArea)
             .ReservationMap = 0
-            .AquiredArea = 1000.25
+            .AquiredArea = 1000.35
             .ResolutionDate = #6/1/2026#
             .PresentStage = "Possession"
             .Save()
         End With
         Dim oAgain As NTLandAquisition = New NTLandAquisition().GetNTLandAquisitionByID(7008, lID)
         Assert.Equal(CByte(0), oAgain.ReservationMap)
-        Assert.Equal(1000.25, oAgain.AquiredArea)
+        Assert.Equal(1000.35, oAgain.AquiredArea)
         Assert.Equal(#6/1/2026#, oAgain.ResolutionDate)
         Assert.Equal("Possession", oAgain.PresentStage)
         Assert.Equal("Done", oAgain.LandAcqRemarks)
@@ -163,8 +163,8 @@ Public Class TemplatesTests
     <Fact>
     Public Sub DPOpinionIsSavedWithUnsetTextsBlankReadBackAndChanged()
         Dim oDP As New NTDPOpinion With {.ProposalID = 7009, .DPopnoinDate = #7/1/2026#, .SanctionDate = #6/20/2026#, .Zone = "R1",
-            .IsAffectedRoad = 1, .DPRoadWidth = 12.5, .RPRoadWidth = 9, .DP205RoadWidth = 15, .DP215RoadWidth = 18,
-            .PlotDimensions = 30.75, .IsPlotDimensionMatch = 1, .IsDevZonigMap = 1}
+            .IsAffectedRoad = 1, .DPRoadWidth = 12.35, .RPRoadWidth = 9, .DP205RoadWidth = 15, .DP215RoadWidth = 18,
+            .PlotDimensions = 30.45, .IsPlotDimensionMatch = 1, .IsDevZonigMap = 1}
         Dim lID As Long = oDP.Save()
         Assert.True(lID > 0)
 
@@ -175,7 +175,7 @@ Public Class TemplatesTests
             Assert.Equal(#6/20/2026#, .SanctionDate)
             Assert.Equal("R1", .Zone)
             Assert.Equal({"", "", "", "", "", ""}, {.OutWardNo, .PropertyAddress, .TypeOfReservation, .SanctionNo, .FinalPlotNo, .DPopnionRemarks})
-            Assert.Equal({12.5, 9, 15, 18, 30.75}, {.DPRoadWidth, .RPRoadWidth, .DP205RoadWidth, .DP215RoadWidth, .PlotDimensions})
+            Assert.Equal({12.35, 9, 15, 18, 30.45}, {.DPRoadWidth, .RPRoadWidth, .DP205RoadWidth, .DP215RoadWidth, .PlotDimensions})
             Assert.Equal({0, 1, 0, 1, 0, 0, 0, 0, 0, 1}, {.IsAffectedResrvation, .IsAffectedRoad, .IsFromSanctionLayout, .IsPlotDimensionMatch,
                 .IsRevisedLayoutReq, .IsSubAmalgmationLayout, .IsSpecialCondition, .IsTownPlannigScheme, .IsBettermentChrgPaid, .IsDevZonigMap})
             .OutWardNo = "DP/9"
