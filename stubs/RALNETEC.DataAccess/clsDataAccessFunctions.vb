@@ -15,6 +15,7 @@ Public Module clsDataAccessFunctions
     Private ReadOnly moConnections As New Dictionary(Of String, SqliteConnection)
     Private ReadOnly moTransactions As New Dictionary(Of SqliteConnection, SqliteTransaction)
 
+    Private ReadOnly moTime As New Regex("'(\d{1,2}:\d{2}:\d{2}(?: ?[AP]M)?)'", RegexOptions.IgnoreCase)
     Private ReadOnly moDate As New Regex("'(\d{1,2})/(\d{1,2})/(\d{4})(?: (\d{1,2}):(\d{2}):(\d{2})(?: ?([AP]M))?)?'", RegexOptions.IgnoreCase)
     Private ReadOnly moConvert As New Regex("CONVERT\s*\(\s*datetime\s*,\s*([^()]*?)\s*\)", RegexOptions.IgnoreCase)
     Private ReadOnly moIsNull As New Regex("\bISNULL\s*\(", RegexOptions.IgnoreCase)
@@ -130,10 +131,12 @@ Public Module clsDataAccessFunctions
     End Function
 
     ''' <summary>
-    ''' Turns the SQL Server forms the library uses into SQLite's: month-first quoted dates into
-    ''' 'yyyy-MM-dd HH:mm:ss', CONVERT(datetime, X) into X and ISNULL( into IFNULL(.
+    ''' Turns the SQL Server forms the library uses into SQLite's: a quoted time alone into that time
+    ''' on 1 January 1900, as SQL Server reads it; month-first quoted dates into 'yyyy-MM-dd HH:mm:ss',
+    ''' CONVERT(datetime, X) into X and ISNULL( into IFNULL(.
     ''' </summary>
     Private Function ToSqlite(ByVal psSql As String) As String
+        psSql = moTime.Replace(psSql, "'1/1/1900 $1'")
         psSql = moDate.Replace(psSql, AddressOf ToIsoDate)
         psSql = moConvert.Replace(psSql, "$1")
         Return moIsNull.Replace(psSql, "IFNULL(")

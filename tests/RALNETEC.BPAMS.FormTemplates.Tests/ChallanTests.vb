@@ -61,7 +61,8 @@ Public Class ChallanTests
     <Fact>
     Public Sub SlipIsIssuedWithItsFeeSet()
         Dim oFees As New LORRETORChallanDetails With {.ScrutinyCharges = 500.35, .DevelopmentCharges = 60, .ChargesHead1 = "9101@@Fee A", .Amount1 = 40.45, .RadaRodaComboHead = "9103@@Rada", .RadaRodaComboCharges = 40}
-        Dim oSlip As LORRETORChallan = NewSlip(5001, "NC", #3/1/2026#, #1/1/1900#, oFees)
+        ' A PaymentDate left empty is saved as SQL Server's no-date, 01/01/1900: the slip is unpaid.
+        Dim oSlip As LORRETORChallan = NewSlip(5001, "NC", #3/1/2026#, Nothing, oFees)
 
         Assert.Equal(1, Find(5001, "NC", 0))
         Assert.Equal(oSlip.ChallanID, moFound.ChallanID)
