@@ -467,6 +467,7 @@ Public Class LORRETORChallanNew
             CommitTrans(True, "DataSource")
 
         Catch oExcep As Exception
+            Call RollBackTrans(bTrnStarted, "DataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "LORRETORChallanNew", "UpdateLORRETORChallan", oExcep.Message)
         End Try
 

@@ -421,6 +421,7 @@ Public Class NTPropertyCard
             RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "DataSource")
 
         Catch exp As Exception
+            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "DataSource")
             ' Callers read 0 as failure.
             CreateNTPropertyCardAttornyDetails = 0
             RALNETEC.DataAccess.clsFunctions.ErrorLog(Date.Today, "RALNETEC.BPAMS.FormTemplates", "NTPropertyCard", "CreateNTPropertyCardAttornyDetails", exp.Message)

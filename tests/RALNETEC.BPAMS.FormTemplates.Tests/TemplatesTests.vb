@@ -234,6 +234,21 @@ Public Class TemplatesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub FailingSaveLeavesNoTransactionOpen()
+        Dim oCard As New NTPropertyCard With {.ProposalID = 7011, .CardCount = 1}
+        oCard.Save()
+        Assert.Equal(0, oCard.CreateNTPropertyCardAttornyDetails(7011, "Holder", "Owner", Double.NaN, "R/1", 1))
+        Dim bBegan As Boolean = RALNETEC.DataAccess.BeginTrans("DataSource")
+        RALNETEC.DataAccess.RollBackTrans(bBegan, "DataSource")
+        Assert.True(bBegan)
+
+        Call New LORRETORChallanNew With {.ProposalId = 7011, .TotalChallanAmount = Double.NaN}.UpdateChallan()
+        bBegan = RALNETEC.DataAccess.BeginTrans("DataSource")
+        RALNETEC.DataAccess.RollBackTrans(bBegan, "DataSource")
+        Assert.True(bBegan)
+    End Sub
+
     Private Shared Function Texts(ByVal poTable As DataTable, ByVal psColumn As String) As String()
         Return poTable.Rows.Cast(Of DataRow)().Select(Function(oRow) CStr(oRow(psColumn))).ToArray()
     End Function
