@@ -115,10 +115,10 @@ Public Class NTAuthorityLetter
             mlAuthorityLetterID = AddData(sSql.ToString, "NT_AuthorityLetter", TCDataSource)
             CreateNTAuthorityLetter = mlAuthorityLetterID
 
-            CommitTrans(bIsTransPending, "DataSource")
+            CommitTrans(bIsTransPending, TCDataSource)
         Catch ex As Exception
             ' Roll back the transaction if an exception occurs.
-            RollBackTrans(bIsTransPending, "DataSource")
+            RollBackTrans(bIsTransPending, TCDataSource)
             CreateNTAuthorityLetter = 0
             mlAuthorityLetterID = 0
             ErrorLog(Today(), "RALNETEC.BPAMS.FormTemplates", "NTAuthorityLetter", "CreateNTAuthorityLetter", ex.Message)
@@ -200,10 +200,10 @@ Public Class NTAuthorityLetter
             bIsTransPending = BeginTrans(TCDataSource)
             UpdateNTAuthorityLetter = UpdateData(sSql.ToString, TCDataSource)
 
-            CommitTrans(bIsTransPending, "DataSource")
+            CommitTrans(bIsTransPending, TCDataSource)
         Catch ex As Exception
             ' Roll back the transaction if an exception occurs.
-            RollBackTrans(bIsTransPending, "DataSource")
+            RollBackTrans(bIsTransPending, TCDataSource)
             ErrorLog(Today(), "RALNETEC.BPAMS.FormTemplates", "NTAuthorityLetter", "UpdateNTAuthorityLetter", ex.Message)
         End Try
     End Function

@@ -167,10 +167,10 @@ Public Class NTBform
             mlBFormID = AddData(sSql.ToString, "NT_Bform", TCDataSource)
             CreateNTBForm = mlBFormID
 
-            CommitTrans(bIsTransPending, "DataSource")
+            CommitTrans(bIsTransPending, TCDataSource)
         Catch ex As Exception
             ' Roll back the transaction if an exception occurs.
-            RollBackTrans(bIsTransPending, "DataSource")
+            RollBackTrans(bIsTransPending, TCDataSource)
             CreateNTBForm = 0
             mlBFormID = 0
             ErrorLog(Today(), "RALNETEC.BPAMS.FormTemplates", "NTBform", "CreateNTBform", ex.Message)
@@ -263,10 +263,10 @@ Public Class NTBform
 
             bIsTransPending = BeginTrans(TCDataSource)
             UpdateNTBForm = UpdateData(sSql.ToString, TCDataSource)
-            CommitTrans(bIsTransPending, "DataSource")
+            CommitTrans(bIsTransPending, TCDataSource)
         Catch ex As Exception
             ' Roll back the transaction if an exception occurs.
-            RollBackTrans(bIsTransPending, "DataSource")
+            RollBackTrans(bIsTransPending, TCDataSource)
             ErrorLog(Today(), "RALNETEC.BPAMS.FormTemplates", "NTBform", "UpdateNTBform", ex.Message)
         End Try
     End Function

@@ -153,10 +153,10 @@ Public Class NTCharityRegistration
             mlCharityRegistrationID = clsDataAccessFunctions.AddData(lsSql.ToString _
                         , "NT_CharityRegistration", "TCDataSource")
             CreateNTCharityRegistration = mlCharityRegistrationID
-            clsDataAccessFunctions.CommitTrans(lbTransaction, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransaction, "TCDataSource")
 
         Catch lex As Exception
-            clsDataAccessFunctions.RollBackTrans(lbTransaction, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransaction, "TCDataSource")
             CreateNTCharityRegistration = 0
             mlCharityRegistrationID = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTCharityRegistration" _
@@ -248,9 +248,9 @@ Public Class NTCharityRegistration
             lbTransaction = clsDataAccessFunctions.BeginTrans("TCDataSource")
             UpdateNTCharityRegistration = clsDataAccessFunctions.UpdateData(lsSql.ToString _
                     , "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbTransaction, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransaction, "TCDataSource")
         Catch lex As Exception
-            clsDataAccessFunctions.RollBackTrans(lbTransaction, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransaction, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates" _
                     , "NTCharityRegistration", "UpdateNTCharityRegistration", lex.Message)
         End Try

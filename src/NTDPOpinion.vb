@@ -336,9 +336,9 @@ Public Class NTDPOpinion
             lblnTrans = BeginTrans("TCDataSource")
             mlDPOpinoinID = AddData(lstr.ToString, "NT_DPOpinion", "TCDataSource")
             CreateNTDPOpinion = mlDPOpinoinID
-            CommitTrans(lblnTrans, "DataSource")
+            CommitTrans(lblnTrans, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(lblnTrans, "DataSource")
+            RollBackTrans(lblnTrans, "TCDataSource")
             CreateNTDPOpinion = 0
             mlDPOpinoinID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTDPOpinion", "CreateNTDPOpinion", ex.Message)
@@ -457,11 +457,11 @@ Public Class NTDPOpinion
             .Append("DPopnionRemarks = ").Append(GetQuote(msDPopnionRemarks)) _
             .Append(" WHERE DPOpinoinID = ").Append(mlDPOpinoinID)
 
-            lblnTrans = BeginTrans()
+            lblnTrans = BeginTrans("TCDataSource")
             UpdateNTDPOpionion = UpdateData(lstr.ToString, "TCDataSource")
-            CommitTrans(lblnTrans)
+            CommitTrans(lblnTrans, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(lblnTrans)
+            RollBackTrans(lblnTrans, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTDPOpinion", "UpdateNTDPOpionion", ex.Message)
         End Try
     End Function

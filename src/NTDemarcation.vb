@@ -95,10 +95,10 @@ Public Class NTDemarcation
             mlDemarcationID = clsDataAccessFunctions.AddData(lsSql.ToString _
                         , "NT_DemarcationHead", "TCDataSource")
             CreateNTDemarcationHead = mlDemarcationID
-            clsDataAccessFunctions.CommitTrans(lbTransaction, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransaction, "TCDataSource")
 
         Catch lex As Exception
-            clsDataAccessFunctions.RollBackTrans(lbTransaction, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransaction, "TCDataSource")
             CreateNTDemarcationHead = 0
             mlDemarcationID = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTDemarcation" _
@@ -180,9 +180,9 @@ Public Class NTDemarcation
             lbTransaction = clsDataAccessFunctions.BeginTrans("TCDataSource")
             UpdateNTDemarcationHead = clsDataAccessFunctions.UpdateData(lsSql.ToString _
                     , "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbTransaction, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransaction, "TCDataSource")
         Catch lex As Exception
-            clsDataAccessFunctions.RollBackTrans(lbTransaction, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransaction, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates" _
                     , "NTDemarcation", "UpdateNTDemarcationHead", lex.Message)
         End Try
@@ -221,10 +221,10 @@ Public Class NTDemarcation
             lbTransaction = clsDataAccessFunctions.BeginTrans("TCDataSource")
             CreateNTDemarcationDetails = clsDataAccessFunctions.AddData(lsSql.ToString _
                         , "NT_DemarcationDetails", "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbTransaction, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransaction, "TCDataSource")
 
         Catch lex As Exception
-            clsDataAccessFunctions.RollBackTrans(lbTransaction, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransaction, "TCDataSource")
             CreateNTDemarcationDetails = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTDemarcation" _
                     , "CreateNTDemarcationDetails", lex.Message)
@@ -276,9 +276,9 @@ Public Class NTDemarcation
             lbTransaction = clsDataAccessFunctions.BeginTrans("TCDataSource")
             clsDataAccessFunctions.UpdateData(lsSql.ToString _
                     , "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbTransaction, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransaction, "TCDataSource")
         Catch lex As Exception
-            clsDataAccessFunctions.RollBackTrans(lbTransaction, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransaction, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates" _
                     , "NTDemarcation", "UpdateNTDemarcationDetails", lex.Message)
         End Try

@@ -85,9 +85,9 @@ Public Class NTDevelopmentAgreement
             lblnTransOn = clsDataAccessFunctions.BeginTrans("TCDataSource")
             mlDevAgreementID = clsDataAccessFunctions.AddData(lsSQL.ToString(), "NT_DevelopmentAgreement", "TCDataSource")
             CreateNTDevelopmentAgreement = mlDevAgreementID
-            clsDataAccessFunctions.CommitTrans(lblnTransOn, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lblnTransOn, "TCDataSource")
         Catch ex As Exception
-            clsDataAccessFunctions.RollBackTrans(lblnTransOn, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lblnTransOn, "TCDataSource")
             CreateNTDevelopmentAgreement = 0
             mlDevAgreementID = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTDevelopmentAgreement", "CreateNTDevelopmentAgreement", ex.Message)
@@ -146,9 +146,9 @@ Public Class NTDevelopmentAgreement
                          " WHERE DevAgreementID = ").Append(mlDevAgreementID)
             lblnTransOn = clsDataAccessFunctions.BeginTrans("TCDataSource")
             UpdateNTDevelopmentAgreement = clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lblnTransOn, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lblnTransOn, "TCDataSource")
         Catch ex As Exception
-            clsDataAccessFunctions.RollBackTrans(lblnTransOn, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lblnTransOn, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTDevelopmentAgreement", "UpdateNTDevelopmentAgreement", ex.Message)
         End Try
     End Function

@@ -63,9 +63,9 @@ Public Class NTDevelopmentLayout
             lblnTransOn = clsDataAccessFunctions.BeginTrans("TCDataSource")
             mlDevLayoutID = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_DevelopmentLayout", "TCDataSource")
             CreateNTDevLayout = mlDevLayoutID
-            clsDataAccessFunctions.CommitTrans(lblnTransOn, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lblnTransOn, "TCDataSource")
         Catch ex As Exception
-            clsDataAccessFunctions.RollBackTrans(lblnTransOn, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lblnTransOn, "TCDataSource")
             CreateNTDevLayout = 0
             mlDevLayoutID = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTDevLayout", "CreateNTDevLayout", ex.Message)
@@ -114,9 +114,9 @@ Public Class NTDevelopmentLayout
                 " WHERE DevLayoutID  = ").Append(mlDevLayoutID)
             lblnTransOn = clsDataAccessFunctions.BeginTrans("TCDataSource")
             UpdateNTDevLayout = clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lblnTransOn, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lblnTransOn, "TCDataSource")
         Catch ex As Exception
-            clsDataAccessFunctions.RollBackTrans(lblnTransOn, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lblnTransOn, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTDevLayout", "UpdateNTDevLayout", ex.Message)
         End Try
     End Function

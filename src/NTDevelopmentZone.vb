@@ -41,9 +41,9 @@ Public Class NTDevelopmentZone
             lblnTransOn = clsDataAccessFunctions.BeginTrans("TCDataSource")
             mlZoneMapID = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_DevelopmentZoneHead", "TCDataSource")
             CreateNTDevelopmentZoneHead = mlZoneMapID
-            clsDataAccessFunctions.CommitTrans(lblnTransOn, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lblnTransOn, "TCDataSource")
         Catch ex As Exception
-            clsDataAccessFunctions.RollBackTrans(lblnTransOn, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lblnTransOn, "TCDataSource")
             CreateNTDevelopmentZoneHead = 0
             mlZoneMapID = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTDevelopmentZone", "CreateNTDevelopmentZoneHead", ex.Message)
@@ -86,9 +86,9 @@ Public Class NTDevelopmentZone
                          "ZoneMapRemarks = ").Append(clsFunctions.GetQuote(msZoneMapRemarks, False)).Append(" WHERE ZoneMapID = ").Append(mlZoneMapID)
             lblnTransOn = clsDataAccessFunctions.BeginTrans("TCDataSource")
             UpdateNTDevelopmentZoneHead = clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lblnTransOn, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lblnTransOn, "TCDataSource")
         Catch ex As Exception
-            clsDataAccessFunctions.RollBackTrans(lblnTransOn, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lblnTransOn, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTDevelopmentZone", "UpdateNTDevelopmentZoneHead", ex.Message)
         End Try
     End Function
@@ -131,9 +131,9 @@ Public Class NTDevelopmentZone
             clsFunctions.GetQuote(ZoneMapDetails, False) & ")")
             lblnTransOn = clsDataAccessFunctions.BeginTrans("TCDataSource")
             CreateNTDevelopmentZoneDetails = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_DevelopmentZoneDetails", "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lblnTransOn, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lblnTransOn, "TCDataSource")
         Catch ex As Exception
-            clsDataAccessFunctions.RollBackTrans(lblnTransOn, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lblnTransOn, "TCDataSource")
             CreateNTDevelopmentZoneDetails = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTDevelopmentZone", "CreateNTDevelopmentZoneDetails", ex.Message)
         End Try
@@ -150,9 +150,9 @@ Public Class NTDevelopmentZone
                     " WHERE ZoneMapID = ").Append(mlZoneMapID).Append(" AND DemarcationID = ").Append(DemarcationID)
             lblnTransOn = clsDataAccessFunctions.BeginTrans("TCDataSource")
             clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lblnTransOn, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lblnTransOn, "TCDataSource")
         Catch ex As Exception
-            clsDataAccessFunctions.RollBackTrans(lblnTransOn, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lblnTransOn, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTDevelopmentZone", "UpdateNTDevelopmentZoneDetails", ex.Message)
         End Try
     End Function

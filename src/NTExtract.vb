@@ -61,10 +61,10 @@ Public Class NTExtract
             lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
             mlExtractID = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_ExtractHead", "TCDataSource")
             lyofReportInTrans = mlExtractID
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
 
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
             lyofReportInTrans = 0
             mlExtractID = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "CreateNTExtractHead", lexErr.Message)
@@ -125,9 +125,9 @@ Public Class NTExtract
 
             lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
             lyofReportInTrans = clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "UpdateNTExtractHead", lexErr.Message)
         End Try
         Return lyofReportInTrans
@@ -177,10 +177,10 @@ Public Class NTExtract
 
             lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
             lyofReportInTrans = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_ExtractDetails", "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
 
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
             lyofReportInTrans = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "CreateNTExtractDetails", lexErr.Message)
         End Try
@@ -237,9 +237,9 @@ Public Class NTExtract
 
             lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
             clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "UpdateNTExtractDetails", lexErr.Message)
         End Try
         Return lyofReportInTrans
@@ -272,10 +272,10 @@ Public Class NTExtract
 
             lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
             lyofReportInTrans = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_ExtractOwnershipDetails", "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
 
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
             lyofReportInTrans = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "CreateNTExtractOwnershipDetails", lexErr.Message)
         End Try
@@ -326,9 +326,9 @@ Public Class NTExtract
 
             lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
             clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "UpdateNTExtractOwnershipDetails", lexErr.Message)
         End Try
         Return lyofReportInTrans
@@ -355,10 +355,10 @@ Public Class NTExtract
 
             lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
             lyofReportInTrans = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_ExtractAttornyGroupDetails", "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
 
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
             lyofReportInTrans = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "CreateNTExtractAttornyGroupDetails", lexErr.Message)
         End Try
@@ -404,9 +404,9 @@ Public Class NTExtract
 
             lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
             clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "UpdateNTExtractAttornyGroupDetails", lexErr.Message)
         End Try
         Return lyofReportInTrans
@@ -435,10 +435,10 @@ Public Class NTExtract
 
             lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
             lyofReportInTrans = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_ExtractAttornyDetails", "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
 
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
             lyofReportInTrans = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "CreateNTExtractAttornyDetails", lexErr.Message)
         End Try
@@ -485,9 +485,9 @@ Public Class NTExtract
 
             lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
             clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "UpdateNTExtractAttornyDetails", lexErr.Message)
         End Try
         Return lyofReportInTrans

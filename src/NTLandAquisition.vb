@@ -284,9 +284,9 @@ Public Class NTLandAquisition
             ' 0.
             mlAquisitionID = AddData(lsSQL.ToString(), "NT_LandAquisition", "TCDataSource")
             CreateNTLandAquisition = mlAquisitionID
-            CommitTrans(lblnTransStarted, "DataSource")
+            CommitTrans(lblnTransStarted, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(lblnTransStarted, "DataSource")
+            RollBackTrans(lblnTransStarted, "TCDataSource")
             CreateNTLandAquisition = 0
             mlAquisitionID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTLandAquisition", "CreateNTLandAquisition", ex.Message)
@@ -374,9 +374,9 @@ Public Class NTLandAquisition
             lsSQL.Append("UPDATE NT_LandAquisition ").Append("SET ProposalID = ").Append(mlProposalID & ", ").Append("OutwardNo = ").Append(GetQuote(msOutwardNo, False) & ", ").Append("AcqDate = ").Append(GetQuote(mdAquisitionDate, False) & ", ").Append("IsAffectedRoadWidening = ").Append(mbIsAffectedRoadWidening & ", ").Append("RoadWideningMap = ").Append(mbRoadWideningMap & ", ").Append("RoadWdnOutwardNo = ").Append(GetQuote(msRoadWideningOutwardNo, False) & ", ").Append("RoadWdnOutwardDate = ").Append(GetQuote(mdRoadWideningOutwardDate, False) & ", ").Append("IsAffectedResrv = ").Append(mbIsAffectedResrv & ", ").Append("ReservationMap = ").Append(mbReservationMap & ", ").Append("ResrvOutwardNo = ").Append(GetQuote(msReservationOutwardNo, False) & ", ").Append("ResrvOutwardDate = ").Append(GetQuote(mdReservationOutwardDate, False) & ", ").Append("IsAcqInitiated = ").Append(mbIsAcqInitiated & ", ").Append("AcqArea = ").Append(mdAcquiredArea & ", ").Append("PurposeAcqProceed = ").Append(GetQuote(msPurposeAcqProceed, False) & ", ").Append("AcqProceedDate = ").Append(GetQuote(mdAquisitionProcedureDate, False) & ", ").Append("GBStandingResoNo = ").Append(GetQuote(msGBStandingResolutionNo, False) & ", ").Append("ResolutionDate = ").Append(GetQuote(mdResolutionDate, False) & ", ").Append("PresentStage = ").Append(GetQuote(msPresentStage, False) & ", ").Append("AwardNo = ").Append(GetQuote(msAwardNo, False) & ", ").Append("CompensationGiven = ").Append(GetQuote(msCompensationGiven, False) & ", ").Append("PossesionOfLand = ").Append(GetQuote(msPossesionOfLand, False) & ", ").Append("IsLORRETORNameAdded = ").Append(mbIsLORRETORNameAdded & ", ").Append("LandAcqRemarks = ").Append(GetQuote(msLandAcqRemarks, False)).Append(" WHERE LandAcqID  = ").Append(mlAquisitionID)
             lblnTransStarted = BeginTrans("TCDataSource")
             UpdateNTLandAquisition = UpdateData(lsSQL.ToString, "TCDataSource")
-            CommitTrans(lblnTransStarted, "DataSource")
+            CommitTrans(lblnTransStarted, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(lblnTransStarted, "DataSource")
+            RollBackTrans(lblnTransStarted, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTLandAquisition", "UpdateNTLandAquisition", ex.Message)
         End Try
     End Function

@@ -78,9 +78,9 @@ Public Class NTLncdArchOrEngrCert
             mlRegistrationID = AddData(lsSQL.ToString(), "NT_ArchOrLERegistration", "TCDataSource")
             CreateNTRegistration = mlRegistrationID
 
-            CommitTrans(lblnTransStarted, "DataSource")
+            CommitTrans(lblnTransStarted, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(lblnTransStarted, "DataSource")
+            RollBackTrans(lblnTransStarted, "TCDataSource")
             ' Any failure returns 0 and clears the id, so a retried Save attempts the insert
             ' again.
             CreateNTRegistration = 0
@@ -146,9 +146,9 @@ Public Class NTLncdArchOrEngrCert
             lsSQL.Append("UPDATE NT_ArchOrLERegistration ").Append("SET ProposalID = ").Append(mlProposalID & ", ").Append("ArchOrEngrSelected = ").Append(mbArchOrEngrSelected & ", ").Append("ArchOrEngrID = ").Append(mlArchOrEngrID & ", ").Append("RegistrationRemarks = ").Append(GetQuote(msRegistrationRemarks, False)).Append(" WHERE RegistrationID  = ").Append(mlRegistrationID)
             lblnTransStarted = BeginTrans("TCDataSource")
             UpdateNTRegistration = UpdateData(lsSQL.ToString, "TCDataSource")
-            CommitTrans(lblnTransStarted, "DataSource")
+            CommitTrans(lblnTransStarted, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(lblnTransStarted, "DataSource")
+            RollBackTrans(lblnTransStarted, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTLncdArchOrEngrCert", "UpdateNTRegistration", ex.Message)
         End Try
     End Function

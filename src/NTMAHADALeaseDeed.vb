@@ -60,10 +60,10 @@ Public Class NTMAHADALeaseDeed
             mlMahadaID = AddData(lsSQL.ToString, "NT_MAHADALeaseDeed", "TCDataSource")
 
             CreateNTMAHADALeaseDeed = mlMahadaID
-            CommitTrans(lblnTransStarted, "DataSource")
+            CommitTrans(lblnTransStarted, "TCDataSource")
 
         Catch lex As Exception
-            RollBackTrans(lblnTransStarted, "DataSource")
+            RollBackTrans(lblnTransStarted, "TCDataSource")
             CreateNTMAHADALeaseDeed = 0
             mlMahadaID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTDevelopmentAgreement", "CreateNTMAHADALeaseDeed", lex.Message)
@@ -129,10 +129,10 @@ Public Class NTMAHADALeaseDeed
             lblnTransStarted = BeginTrans("TCDataSource")
             UpdateNTMAHADALeaseDeed = UpdateData(lsSQL.ToString, "TCDataSource")
 
-            CommitTrans(lblnTransStarted, "DataSource")
+            CommitTrans(lblnTransStarted, "TCDataSource")
 
         Catch lex As Exception
-            RollBackTrans(lblnTransStarted, "DataSource")
+            RollBackTrans(lblnTransStarted, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NT_MAHADALeaseDeed", "UpdateNTMAHADALeaseDeed", lex.Message)
         End Try
     End Function

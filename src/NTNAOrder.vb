@@ -108,10 +108,10 @@ Public Class NTNAOrder
             mlNAOrderID = AddData(lsSQL.ToString, "NT_NAOrder", "TCDataSource")
 
             CreateNTNAOrder = mlNAOrderID
-            CommitTrans(lblnTransStarted, "DataSource")
+            CommitTrans(lblnTransStarted, "TCDataSource")
 
         Catch lex As Exception
-            RollBackTrans(lblnTransStarted, "DataSource")
+            RollBackTrans(lblnTransStarted, "TCDataSource")
             CreateNTNAOrder = 0
             mlNAOrderID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTNAOrder", "CreateNTNAOrder", lex.Message)
@@ -182,10 +182,10 @@ Public Class NTNAOrder
             lblnTransStarted = BeginTrans("TCDataSource")
             UpdateNTNAOrder = UpdateData(lsSQL.ToString, "TCDataSource")
 
-            CommitTrans(lblnTransStarted, "DataSource")
+            CommitTrans(lblnTransStarted, "TCDataSource")
 
         Catch lex As Exception
-            RollBackTrans(lblnTransStarted, "DataSource")
+            RollBackTrans(lblnTransStarted, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTNAOrder", "UpdateNTNAOrder", lex.Message)
         End Try
     End Function

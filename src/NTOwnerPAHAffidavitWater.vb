@@ -80,9 +80,9 @@ Public Class NTOwnerPAHAffidavitWater
             mlWaterAffidavitID = AddData(lsSQL.ToString, "NT_OwnerPAHAffdvtWater", "TCDataSource")
 
             CreateNTWaterAffidavit = mlWaterAffidavitID
-            CommitTrans(lblnTransStarted, "DataSource")
+            CommitTrans(lblnTransStarted, "TCDataSource")
         Catch lex As Exception
-            RollBackTrans(lblnTransStarted, "DataSource")
+            RollBackTrans(lblnTransStarted, "TCDataSource")
             CreateNTWaterAffidavit = 0
             mlWaterAffidavitID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTWaterAffidavit", "CreateNTWaterAffidavit", lex.Message)
@@ -149,10 +149,10 @@ Public Class NTOwnerPAHAffidavitWater
             lblnTransStarted = BeginTrans("TCDataSource")
             UpdateNTWaterAffidavit = UpdateData(lsSQL.ToString, "TCDataSource")
 
-            CommitTrans(lblnTransStarted, "DataSource")
+            CommitTrans(lblnTransStarted, "TCDataSource")
 
         Catch lex As Exception
-            RollBackTrans(lblnTransStarted, "DataSource")
+            RollBackTrans(lblnTransStarted, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTWaterAffidavit", "UpdateNTWaterAffidavit", lex.Message)
         End Try
     End Function

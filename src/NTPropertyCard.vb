@@ -66,10 +66,10 @@ Public Class NTPropertyCard
             ' issues UPDATE ... WHERE CardID = 42.
             mlCardID = RALNETEC.DataAccess.clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_PropCardHead", "TCDataSource")
             CreateNTPropertyCardHead = mlCardID
-            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "TCDataSource")
 
         Catch exp As Exception
-            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "TCDataSource")
             CreateNTPropertyCardHead = 0
             ' CardID goes back to 0 on failure so Save stays on the insert path. A retry then
             ' tries to create the head again rather than update a row that was never written.
@@ -140,10 +140,10 @@ Public Class NTPropertyCard
             lsSQL.Append("UPDATE NT_PropCardHead ").Append("SET ProposalID = ").Append(mlProposalID & ", ").Append("CardCount = ").Append(mbCardCount & ", ").Append("CardRemarks = " & RALNETEC.DataAccess.clsFunctions.GetQuote(msCardRemarks)).Append(" WHERE CardID = ").Append(mlCardID)
             lbTransactionOn = RALNETEC.DataAccess.clsDataAccessFunctions.BeginTrans("TCDataSource")
             UpdateNTPropertyCardHead = RALNETEC.DataAccess.clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "TCDataSource")
 
         Catch exp As Exception
-            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "TCDataSource")
             RALNETEC.DataAccess.clsFunctions.ErrorLog(Date.Today, "RALNETEC.BPAMS.FormTemplates", "NTPropertyCard", "UpdateNTPropertyCardHead", exp.Message)
         End Try
     End Function
@@ -188,10 +188,10 @@ Public Class NTPropertyCard
             lsSQL.Append("INSERT INTO NT_PropCardDetails").Append("(CardID, CardNo,").Append("ProposalID, SurveyNo,").Append("SheetNo, CardDate,").Append("OwnerCount, CumulativeArea,").Append("AreaDivision, AreaGroupCount,").Append("PAHCount, PAHGroupCount,").Append("BIChecked) ").Append("VALUES(").Append(mlCardID & ", ").Append(CardNo & ", ").Append(ProposalID & ", ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(SurveyNo) & ", ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(SheetNo) & ", ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(CardDate) & ", ").Append(OwnerCount & ", ").Append(CumulativeArea & ", ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(AreaDivision) & " , ").Append(AreaGroupCount & ", ").Append(PAHCount & ", ").Append(PAHGroupCount & ", ").Append(BIChecked & ")")
             lbTransactionOn = RALNETEC.DataAccess.clsDataAccessFunctions.BeginTrans("TCDataSource")
             CreateNTPropertyCardDetails = RALNETEC.DataAccess.clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_PropCardDetails", "TCDataSource")
-            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "TCDataSource")
 
         Catch exp As Exception
-            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "TCDataSource")
             ' Callers read 0 as failure. On success the value is whatever key AddData returned.
             CreateNTPropertyCardDetails = 0
             RALNETEC.DataAccess.clsFunctions.ErrorLog(Date.Today, "RALNETEC.BPAMS.FormTemplates", "NTPropertyCard", "CreateNTPropertyCardDetails", exp.Message)
@@ -249,10 +249,10 @@ Public Class NTPropertyCard
 
             lbTransactionOn = RALNETEC.DataAccess.clsDataAccessFunctions.BeginTrans("TCDataSource")
             RALNETEC.DataAccess.clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "TCDataSource")
 
         Catch exp As Exception
-            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "TCDataSource")
             RALNETEC.DataAccess.clsFunctions.ErrorLog(Date.Today, "RALNETEC.BPAMS.FormTemplates", "NTPropertyCard", "UpdateNTPropertyCardDetails", exp.Message)
         End Try
     End Function
@@ -278,10 +278,10 @@ Public Class NTPropertyCard
 
             lbTransactionOn = RALNETEC.DataAccess.clsDataAccessFunctions.BeginTrans("TCDataSource")
             CreateNTPropertyCardOwnershipDetails = RALNETEC.DataAccess.clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_PropCardOwnerDetails", "TCDataSource")
-            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "TCDataSource")
 
         Catch exp As Exception
-            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "TCDataSource")
             ' Callers read 0 as failure.
             CreateNTPropertyCardOwnershipDetails = 0
             RALNETEC.DataAccess.clsFunctions.ErrorLog(Date.Today, "RALNETEC.BPAMS.FormTemplates", "NTPropertyCard", "CreateNTPropertyCardOwnershipDetails", exp.Message)
@@ -327,10 +327,10 @@ Public Class NTPropertyCard
 
             lbTransactionOn = RALNETEC.DataAccess.clsDataAccessFunctions.BeginTrans("TCDataSource")
             RALNETEC.DataAccess.clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "TCDataSource")
 
         Catch exp As Exception
-            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "TCDataSource")
             RALNETEC.DataAccess.clsFunctions.ErrorLog(Date.Today, "RALNETEC.BPAMS.FormTemplates", "NTPropertyCard", "UpdateNTPropertyCardOwnershipDetails", exp.Message)
         End Try
     End Function
@@ -352,10 +352,10 @@ Public Class NTPropertyCard
 
             lbTransactionOn = RALNETEC.DataAccess.clsDataAccessFunctions.BeginTrans("TCDataSource")
             CreateNTPropertyCardAttornyGroupDetails = RALNETEC.DataAccess.clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_PropCardAttorGrpDetails", "TCDataSource")
-            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "TCDataSource")
 
         Catch exp As Exception
-            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "TCDataSource")
             CreateNTPropertyCardAttornyGroupDetails = 0
             RALNETEC.DataAccess.clsFunctions.ErrorLog(Date.Today, "RALNETEC.BPAMS.FormTemplates", "NTPropertyCard", "CreateNTPropertyCardAttornyGroupDetails", exp.Message)
         End Try
@@ -393,10 +393,10 @@ Public Class NTPropertyCard
 
             lbTransactionOn = RALNETEC.DataAccess.clsDataAccessFunctions.BeginTrans("TCDataSource")
             RALNETEC.DataAccess.clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "TCDataSource")
 
         Catch exp As Exception
-            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "TCDataSource")
             RALNETEC.DataAccess.clsFunctions.ErrorLog(Date.Today, "RALNETEC.BPAMS.FormTemplates", "NTPropertyCard", "UpdateNTPropertyCardAttornyGroupDetails", exp.Message)
         End Try
     End Function
@@ -418,10 +418,10 @@ Public Class NTPropertyCard
 
             lbTransactionOn = RALNETEC.DataAccess.clsDataAccessFunctions.BeginTrans("TCDataSource")
             CreateNTPropertyCardAttornyDetails = RALNETEC.DataAccess.clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_PropCardAttorDetails", "TCDataSource")
-            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "TCDataSource")
 
         Catch exp As Exception
-            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "TCDataSource")
             ' Callers read 0 as failure.
             CreateNTPropertyCardAttornyDetails = 0
             RALNETEC.DataAccess.clsFunctions.ErrorLog(Date.Today, "RALNETEC.BPAMS.FormTemplates", "NTPropertyCard", "CreateNTPropertyCardAttornyDetails", exp.Message)
@@ -460,10 +460,10 @@ Public Class NTPropertyCard
 
             lbTransactionOn = RALNETEC.DataAccess.clsDataAccessFunctions.BeginTrans("TCDataSource")
             RALNETEC.DataAccess.clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.CommitTrans(lbTransactionOn, "TCDataSource")
 
         Catch exp As Exception
-            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "DataSource")
+            RALNETEC.DataAccess.clsDataAccessFunctions.RollBackTrans(lbTransactionOn, "TCDataSource")
             RALNETEC.DataAccess.clsFunctions.ErrorLog(Date.Today, "RALNETEC.BPAMS.FormTemplates", "NTPropertyCard", "UpdateNTPropertyCardAttornyDetails", exp.Message)
         End Try
     End Function

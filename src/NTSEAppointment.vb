@@ -88,9 +88,9 @@ Public Class NTSEAppointment
             mlSEAppointmentID = AddData(strSQLQuery.ToString, "NT_SEAppointLetter", "TCDataSource")
 
             CreateNTSEAppointment = mlSEAppointmentID
-            CommitTrans(tnTransaction, "DataSource")
+            CommitTrans(tnTransaction, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(tnTransaction, "DataSource")
+            RollBackTrans(tnTransaction, "TCDataSource")
             CreateNTSEAppointment = 0
             mlSEAppointmentID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTSEAppointment", "CreateNTSEAppointment", ex.Message)
@@ -157,9 +157,9 @@ Public Class NTSEAppointment
 
             UpdateNTSEAppointment = UpdateData(strSQLQuery.ToString, "TCDataSource")
 
-            CommitTrans(tnTransaction, "DataSource")
+            CommitTrans(tnTransaction, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(tnTransaction, "DataSource")
+            RollBackTrans(tnTransaction, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTSEAppointment", "UpdateNTSEAppointment", ex.Message)
         End Try
     End Function

@@ -116,9 +116,9 @@ Public Class NTSocietyNOC
             mlSocietyNOCID = AddData(strSQLQuery.ToString, "NT_SocietyNOC", "TCDataSource")
 
             CreateNTSocietyNOC = mlSocietyNOCID
-            CommitTrans(tnTransaction, "DataSource")
+            CommitTrans(tnTransaction, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(tnTransaction, "DataSource")
+            RollBackTrans(tnTransaction, "TCDataSource")
             CreateNTSocietyNOC = 0
             mlSocietyNOCID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTSocietyNOC", "CreateNTSocietyNOC", ex.Message)
@@ -178,9 +178,9 @@ Public Class NTSocietyNOC
 
             UpdateNTSocietyNOC = UpdateData(strSQLQuery.ToString, "TCDataSource")
 
-            CommitTrans(tnTransaction, "DataSource")
+            CommitTrans(tnTransaction, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(tnTransaction, "DataSource")
+            RollBackTrans(tnTransaction, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTSocietyNOC", "UpdateNTSocietyNOC", ex.Message)
         End Try
     End Function

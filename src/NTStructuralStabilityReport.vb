@@ -104,9 +104,9 @@ Public Class NTStructuralStabilityReport
             mlReportID = AddData(strSQLQuery.ToString, "NT_StructuralStability", "TCDataSource")
 
             CreateNTStructuralStabilityReport = mlReportID
-            CommitTrans(tnTransaction, "DataSource")
+            CommitTrans(tnTransaction, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(tnTransaction, "DataSource")
+            RollBackTrans(tnTransaction, "TCDataSource")
             CreateNTStructuralStabilityReport = 0
             mlReportID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTStructuralStructuralStabilityReport", "CreateNTStructuralStabilityReport", ex.Message)
@@ -169,9 +169,9 @@ Public Class NTStructuralStabilityReport
 
             UpdateNTStructuralStabilityReport = UpdateData(strSQLQuery.ToString, "TCDataSource")
 
-            CommitTrans(tnTransaction, "DataSource")
+            CommitTrans(tnTransaction, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(tnTransaction, "DataSource")
+            RollBackTrans(tnTransaction, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTStructuralStabilityReport", "UpdateNTStructuralStabilityReport", ex.Message)
         End Try
     End Function

@@ -121,10 +121,10 @@ Public Class NTTPOpinion
             llngTransCount = BeginTrans("TCDataSource")
             mlTPOpinionID = AddData(lobjSB.ToString, "NT_TPOpinion", "TCDataSource")
             CreateNTTPOpinion = mlTPOpinionID
-            CommitTrans(llngTransCount, "DataSource")
+            CommitTrans(llngTransCount, "TCDataSource")
 
         Catch ex As Exception
-            RollBackTrans(llngTransCount, "DataSource")
+            RollBackTrans(llngTransCount, "TCDataSource")
             CreateNTTPOpinion = 0
             mlTPOpinionID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTPOpinion", "CreateNTTPOpinion", ex.Message)
@@ -188,9 +188,9 @@ Public Class NTTPOpinion
             lobjSB.Append(" WHERE TPOpinionID = ").Append(mlTPOpinionID)
             llngTransCount = BeginTrans("TCDataSource")
             UpdateNTTPOpinion = UpdateData(lobjSB.ToString, "TCDataSource")
-            CommitTrans(llngTransCount, "DataSource")
+            CommitTrans(llngTransCount, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(llngTransCount, "DataSource")
+            RollBackTrans(llngTransCount, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTPOpinion", "UpdateNTTPOpinion", ex.Message)
         End Try
     End Function

@@ -53,9 +53,9 @@ Public Class NTTaxClearance
             llRet = BeginTrans("TCDataSource")
             mlCertificateID = AddData(loSQL.ToString, "NT_TaxCertificateHead", "TCDataSource")
             CreateNTTaxCertificateHead = mlCertificateID
-            CommitTrans(llRet, "DataSource")
+            CommitTrans(llRet, "TCDataSource")
         Catch expErr As Exception
-            RollBackTrans(llRet, "DataSource")
+            RollBackTrans(llRet, "TCDataSource")
             CreateNTTaxCertificateHead = 0
             mlCertificateID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTaxCertificate", "CreateNTTaxCertificateHead", expErr.Message)
@@ -101,10 +101,10 @@ Public Class NTTaxClearance
             loSQL.Append(" WHERE CertificateID = ").Append(mlCertificateID)
             llRet = BeginTrans("TCDataSource")
             UpdateNTTaxCertificateHead = UpdateData(loSQL.ToString, "TCDataSource")
-            CommitTrans(llRet, "DataSource")
+            CommitTrans(llRet, "TCDataSource")
 
         Catch expErr As Exception
-            RollBackTrans(llRet, "DataSource")
+            RollBackTrans(llRet, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTaxCertificate", "UpdateNTTaxCertificateHead", expErr.Message)
         End Try
     End Function
@@ -124,9 +124,9 @@ Public Class NTTaxClearance
             loSQL.Append(GetQuote(OutwardDate) & ", ").Append(GetQuote(ValidTillDate) & ")")
             llRet = BeginTrans("TCDataSource")
             CreateNTTaxCertificateDetails = AddData(loSQL.ToString, "NT_TaxClearanceDetails", "TCDataSource")
-            CommitTrans(llRet, "DataSource")
+            CommitTrans(llRet, "TCDataSource")
         Catch expErr As Exception
-            RollBackTrans(llRet, "DataSource")
+            RollBackTrans(llRet, "TCDataSource")
             CreateNTTaxCertificateDetails = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTaxCertificate", "CreateNTTaxCertificateDetails", expErr.Message)
         End Try
@@ -152,10 +152,10 @@ Public Class NTTaxClearance
             loSQL.Append(" WHERE CertificateID = ").Append(mlCertificateID).Append(" AND OwnerID = ").Append(OwnerID)
             llRet = BeginTrans("TCDataSource")
             UpdateData(loSQL.ToString, "TCDataSource")
-            CommitTrans(llRet, "DataSource")
+            CommitTrans(llRet, "TCDataSource")
 
         Catch expErr As Exception
-            RollBackTrans(llRet, "DataSource")
+            RollBackTrans(llRet, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTaxCertificate", "UpdateNTTaxCertificateDetails", expErr.Message)
         End Try
     End Function

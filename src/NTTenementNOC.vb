@@ -62,9 +62,9 @@ Public Class NTTenementNOC
             llRet = BeginTrans("TCDataSource")
             mlTenementNOCID = AddData(loSQL.ToString, "NT_TenementNOC", "TCDataSource")
             CreateNTTenementNOC = mlTenementNOCID
-            CommitTrans(llRet, "DataSource")
+            CommitTrans(llRet, "TCDataSource")
         Catch expErr As Exception
-            RollBackTrans(llRet, "DataSource")
+            RollBackTrans(llRet, "TCDataSource")
             CreateNTTenementNOC = 0
             mlTenementNOCID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTenementNOC", "CreateNTTenementNOC", expErr.Message)
@@ -111,10 +111,10 @@ Public Class NTTenementNOC
             loSQL.Append(" WHERE TenementNOCID = ").Append(mlTenementNOCID)
             llRet = BeginTrans("TCDataSource")
             UpdateNTTenementNOC = UpdateData(loSQL.ToString, "TCDataSource")
-            CommitTrans(llRet, "DataSource")
+            CommitTrans(llRet, "TCDataSource")
 
         Catch expErr As Exception
-            RollBackTrans(llRet, "DataSource")
+            RollBackTrans(llRet, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTenementNOC", "UpdateNTTenementNOC", expErr.Message)
         End Try
     End Function

@@ -89,9 +89,9 @@ Public Class NTTitleSearch
             llRet = BeginTrans("TCDataSource")
             mlReportID = AddData(loSQL.ToString, "NT_TitleSearchReport", "TCDataSource")
             CreateNTReport = mlReportID
-            CommitTrans(llRet, "DataSource")
+            CommitTrans(llRet, "TCDataSource")
         Catch expErr As Exception
-            RollBackTrans(llRet, "DataSource")
+            RollBackTrans(llRet, "TCDataSource")
             CreateNTReport = 0
             mlReportID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTitleSearch", "CreateNTReport", expErr.Message)
@@ -144,10 +144,10 @@ Public Class NTTitleSearch
             loSQL.Append(" WHERE ReportID = ").Append(mlReportID)
             llRet = BeginTrans("TCDataSource")
             UpdateNTReport = UpdateData(loSQL.ToString, "TCDataSource")
-            CommitTrans(llRet, "DataSource")
+            CommitTrans(llRet, "TCDataSource")
 
         Catch expErr As Exception
-            RollBackTrans(llRet, "DataSource")
+            RollBackTrans(llRet, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTitleSearch", "UpdateNTReport", expErr.Message)
         End Try
     End Function

@@ -73,10 +73,10 @@ Public Class NTWaterNOC
             llngTransCount = BeginTrans("TCDataSource")
             mlWaterNOCID = AddData(lobjSB.ToString, "NT_WaterNOC", "TCDataSource")
             CreateNTWaterNOC = mlWaterNOCID
-            CommitTrans(llngTransCount, "DataSource")
+            CommitTrans(llngTransCount, "TCDataSource")
 
         Catch ex As Exception
-            RollBackTrans(llngTransCount, "DataSource")
+            RollBackTrans(llngTransCount, "TCDataSource")
             CreateNTWaterNOC = 0
             mlWaterNOCID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTWaterNOC", "CreateNTWaterNOC", ex.Message)
@@ -133,10 +133,10 @@ Public Class NTWaterNOC
 
             llngTransCount = BeginTrans("TCDataSource")
             UpdateNTWaterNOC = UpdateData(lobjSB.ToString, "TCDataSource")
-            CommitTrans(llngTransCount, "DataSource")
+            CommitTrans(llngTransCount, "TCDataSource")
 
         Catch ex As Exception
-            RollBackTrans(llngTransCount, "DataSource")
+            RollBackTrans(llngTransCount, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTWaterNOC", "UpdateNTWaterNOC", ex.Message)
         End Try
     End Function

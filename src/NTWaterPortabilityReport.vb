@@ -95,10 +95,10 @@ Public Class NTWaterPortabilityReport
             llngTransCount = BeginTrans("TCDataSource")
             mlReportID = AddData(lobjSB.ToString, "NT_WaterPortabilityReport", "TCDataSource")
             CreateNTWaterPortabilityReport = mlReportID
-            CommitTrans(llngTransCount, "DataSource")
+            CommitTrans(llngTransCount, "TCDataSource")
 
         Catch ex As Exception
-            RollBackTrans(llngTransCount, "DataSource")
+            RollBackTrans(llngTransCount, "TCDataSource")
             CreateNTWaterPortabilityReport = 0
             mlReportID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTStructuralWaterPortabilityReport", "CreateNTWaterPortabilityReport", ex.Message)
@@ -159,10 +159,10 @@ Public Class NTWaterPortabilityReport
 
             llngTransCount = BeginTrans("TCDataSource")
             UpdateNTWaterPortabilityReport = UpdateData(lobjSB.ToString, "TCDataSource")
-            CommitTrans(llngTransCount, "DataSource")
+            CommitTrans(llngTransCount, "TCDataSource")
 
         Catch ex As Exception
-            RollBackTrans(llngTransCount, "DataSource")
+            RollBackTrans(llngTransCount, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTWaterPortabilityReport", "UpdateNTWaterPortabilityReport", ex.Message)
         End Try
     End Function

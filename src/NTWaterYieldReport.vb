@@ -104,9 +104,9 @@ Public Class NTWaterYieldReport
             ' result.
             mlReportID = AddData(lstrSQL.ToString, "NT_WaterYieldReport", "TCDataSource")
             CreateNTWaterYieldReport = mlReportID
-            CommitTrans(llngTransactionID, "DataSource")
+            CommitTrans(llngTransactionID, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(llngTransactionID, "DataSource")
+            RollBackTrans(llngTransactionID, "TCDataSource")
             CreateNTWaterYieldReport = 0
             mlReportID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", _
@@ -187,9 +187,9 @@ Public Class NTWaterYieldReport
             llngTransactionID = BeginTrans("TCDataSource")
             llngRowsAffected = UpdateData(lstrSQL.ToString, "TCDataSource")
             UpdateNTWaterYieldReport = llngRowsAffected
-            CommitTrans(llngTransactionID, "DataSource")
+            CommitTrans(llngTransactionID, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(llngTransactionID, "DataSource")
+            RollBackTrans(llngTransactionID, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", _
                         "NTWaterYieldReport", "UpdateNTWaterYieldReport", ex.Message)
         End Try

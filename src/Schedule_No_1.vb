@@ -70,9 +70,9 @@ Public Class NTPlotAmalgamation
             llTransID = clsDataAccessFunctions.BeginTrans("TCDataSource")
             mlPlotAmalgamationID = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_PlotAmalgamation", "TCDataSource")
             CreateNTPlotAmalgamation = mlPlotAmalgamationID
-            clsDataAccessFunctions.CommitTrans(llTransID, "DataSource")
+            clsDataAccessFunctions.CommitTrans(llTransID, "TCDataSource")
         Catch ex As Exception
-            clsDataAccessFunctions.RollBackTrans(llTransID, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(llTransID, "TCDataSource")
             CreateNTPlotAmalgamation = 0
             mlPlotAmalgamationID = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTPlotAmalgamation", "CreateNTPlotAmalgamation", ex.Message)
@@ -115,9 +115,9 @@ Public Class NTPlotAmalgamation
             lsSQL.Append("UPDATE NT_PlotAmalgamation ").Append("SET ProposalID = ").Append(mlProposalID & ", ").Append("OutwardNo = ").Append(clsFunctions.GetQuote(msOutwardNo) & ", ").Append("PlotArea = ").Append(mdPlotArea & ", ").Append("PlotAmalgamationDate = ").Append(clsFunctions.GetQuote(mdPlotAmalgamationDate) & ", ").Append("PlotAmalgamationRemarks = ").Append(clsFunctions.GetQuote(msPlotAmalgamationRemarks)).Append(" WHERE PlotAmalgamationID  = ").Append(mlPlotAmalgamationID)
             llTransID = clsDataAccessFunctions.BeginTrans("TCDataSource")
             UpdateNTPlotAmalgamation = clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(llTransID, "DataSource")
+            clsDataAccessFunctions.CommitTrans(llTransID, "TCDataSource")
         Catch ex As Exception
-            clsDataAccessFunctions.RollBackTrans(llTransID, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(llTransID, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTPlotAmalgamation", "UpdateNTPlotAmalgamation", ex.Message)
         End Try
     End Function
@@ -202,9 +202,9 @@ Public Class NTPlotSubdivision
             llTransID = clsDataAccessFunctions.BeginTrans("TCDataSource")
             mlPlotSubdivisionID = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_PlotSubdivision", "TCDataSource")
             CreateNTPlotSubdivision = mlPlotSubdivisionID
-            clsDataAccessFunctions.CommitTrans(llTransID, "DataSource")
+            clsDataAccessFunctions.CommitTrans(llTransID, "TCDataSource")
         Catch ex As Exception
-            clsDataAccessFunctions.RollBackTrans(llTransID, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(llTransID, "TCDataSource")
             CreateNTPlotSubdivision = 0
             mlPlotSubdivisionID = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTPlotSubdivision", "CreateNTPlotSubdivision", ex.Message)
@@ -247,9 +247,9 @@ Public Class NTPlotSubdivision
             lsSQL.Append("UPDATE NT_PlotSubdivision ").Append("SET ProposalID = ").Append(mlProposalID & ", ").Append("OutwardNo = ").Append(clsFunctions.GetQuote(msOutwardNo) & ", ").Append("PlotArea = ").Append(mdPlotArea & ", ").Append("PlotSubdivisionDate = ").Append(clsFunctions.GetQuote(mdPlotSubdivisionDate) & ", ").Append("PlotSubdivisionRemarks = ").Append(clsFunctions.GetQuote(msPlotSubdivisionRemarks)).Append(" WHERE PlotSubdivisionID  = ").Append(mlPlotSubdivisionID)
             llTransID = clsDataAccessFunctions.BeginTrans("TCDataSource")
             UpdateNTPlotSubdivision = clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(llTransID, "DataSource")
+            clsDataAccessFunctions.CommitTrans(llTransID, "TCDataSource")
         Catch ex As Exception
-            clsDataAccessFunctions.RollBackTrans(llTransID, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(llTransID, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTPlotSubdivision", "UpdateNTPlotSubdivision", ex.Message)
         End Try
     End Function

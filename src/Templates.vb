@@ -59,9 +59,9 @@ Public Class NTFerfar
             mlFerfarID = AddData(lsSQL.ToString, "NT_FerfarHead", "TCDataSource")
             CreateNTFerfarHead = mlFerfarID
 
-            CommitTrans(lbBeginTrans, "DataSource")
+            CommitTrans(lbBeginTrans, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(lbBeginTrans, "DataSource")
+            RollBackTrans(lbBeginTrans, "TCDataSource")
             CreateNTFerfarHead = 0
             mlFerfarID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTFerfar", "CreateNTFerfarHead", ex.Message)
@@ -111,9 +111,9 @@ Public Class NTFerfar
 
             UpdateNTFerfarHead = UpdateData(lsSQL.ToString, "TCDataSource")
 
-            CommitTrans(lbBeginTrans, "DataSource")
+            CommitTrans(lbBeginTrans, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(lbBeginTrans, "DataSource")
+            RollBackTrans(lbBeginTrans, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTFerfar", "UpdateNTFerfarHead", ex.Message)
         End Try
     End Function
@@ -141,9 +141,9 @@ Public Class NTFerfar
 
             CreateNTFerfarDetails = AddData(lsSQL.ToString, "NT_FerfarDetails", "TCDataSource")
 
-            CommitTrans(lbBeginTrans, "DataSource")
+            CommitTrans(lbBeginTrans, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(lbBeginTrans, "DataSource")
+            RollBackTrans(lbBeginTrans, "TCDataSource")
             CreateNTFerfarDetails = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTFerfar", "CreateNTFerfarDetails", ex.Message)
         End Try
@@ -171,9 +171,9 @@ Public Class NTFerfar
 
             lbBeginTrans = BeginTrans("TCDataSource")
             UpdateData(lsSQL.ToString, "TCDataSource")
-            CommitTrans(lbBeginTrans, "DataSource")
+            CommitTrans(lbBeginTrans, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(lbBeginTrans, "DataSource")
+            RollBackTrans(lbBeginTrans, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTFerfar", "UpdateNTFerfarDetails", ex.Message)
         End Try
     End Function
@@ -248,9 +248,9 @@ Public Class NTFireNOC
             mlFireNOCID = AddData(lsSQL.ToString, "NT_FireNOC", "TCDataSource")
             CreateNTFireNOC = mlFireNOCID
 
-            CommitTrans(lbBeginTrans, "DataSource")
+            CommitTrans(lbBeginTrans, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(lbBeginTrans, "DataSource")
+            RollBackTrans(lbBeginTrans, "TCDataSource")
             CreateNTFireNOC = 0
             mlFireNOCID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTFireNOC", "CreateNTFireNOC", ex.Message)
@@ -298,9 +298,9 @@ Public Class NTFireNOC
 
             lbBeginTrans = BeginTrans("TCDataSource")
             UpdateNTFireNOC = UpdateData(lsSQL.ToString, "TCDataSource")
-            CommitTrans(lbBeginTrans, "DataSource")
+            CommitTrans(lbBeginTrans, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(lbBeginTrans, "DataSource")
+            RollBackTrans(lbBeginTrans, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTFireNOC", "UpdateNTFireNOC", ex.Message)
         End Try
     End Function

@@ -120,9 +120,9 @@ Public Class NTAllotmentLetter
             ' insert.
             mlAllotmentLetterID = clsDataAccessFunctions.AddData(lsSql.ToString, "NT_AllotmentLetterSociety", "TCDataSource")
             CreateNTAllotmentLetter = mlAllotmentLetterID
-            clsDataAccessFunctions.CommitTrans(lbTransBegun, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
         Catch ex As Exception
-            clsDataAccessFunctions.RollBackTrans(lbTransBegun, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             ' Nothing assigned to a Long yields 0, so a failed insert resets the ID and a later
             ' Save inserts again.
             CreateNTAllotmentLetter = Nothing
@@ -188,9 +188,9 @@ Public Class NTAllotmentLetter
             lsSql.Append("UPDATE NT_AllotmentLetterSociety ").Append("SET ProposalID = ").Append(mlProposalID & ", ").Append("NameOfSociety = ").Append(clsFunctions.GetQuote(msNameOfSociety, False) & ", ").Append("AllotmentDate = ").Append(clsFunctions.GetQuote(mdAllotmentDate, False) & ", ").Append("Address = ").Append(clsFunctions.GetQuote(msAddress, False) & ", ").Append("Area = ").Append(mdAllotmentArea & ", ").Append("PersonToAllot = ").Append(clsFunctions.GetQuote(msPersonToAllot, False) & ", ").Append("ConditionInLetter = ").Append(clsFunctions.GetQuote(msConditionInLetter, False) & ", ").Append("AllotmentLetterRemarks = ").Append(clsFunctions.GetQuote(msAllotmentLetterRemarks, False)).Append(" WHERE AllotmentLetterID  = ").Append(mlAllotmentLetterID)
             lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
             UpdateNTAllotmentLetter = clsDataAccessFunctions.UpdateData(lsSql.ToString, "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbTransBegun, "DataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
         Catch ex As Exception
-            clsDataAccessFunctions.RollBackTrans(lbTransBegun, "DataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTAllotmentLetter", "UpdateNTAllotmentLetter", ex.Message)
         End Try
     End Function

@@ -1,5 +1,6 @@
 <Collection("Database")>
 Public Class CertificateTemplatesTests
+    Inherits TCTransactionCheck
 
     <Fact>
     Public Sub AllotmentLetterIsSavedReadBackAndChanged()

@@ -17,3 +17,13 @@ End Class
 Public Class DatabaseCollection
     Implements ICollectionFixture(Of DatabaseFixture)
 End Class
+
+''' <summary>After each test, fails when a save left a transaction open on TCDataSource, and ends it.</summary>
+Public MustInherit Class TCTransactionCheck
+    Implements IDisposable
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Dim bBegan As Boolean = RALNETEC.DataAccess.BeginTrans("TCDataSource")
+        RALNETEC.DataAccess.RollBackTrans(True, "TCDataSource")
+        Assert.True(bBegan, "A transaction was left open on TCDataSource.")
+    End Sub
+End Class

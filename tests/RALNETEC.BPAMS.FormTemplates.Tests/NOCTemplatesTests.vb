@@ -1,5 +1,6 @@
 <Collection("Database")>
 Public Class NOCTemplatesTests
+    Inherits TCTransactionCheck
 
     <Fact>
     Public Sub SEAppointmentIsSavedReadBackAndChanged()

@@ -1,5 +1,6 @@
 <Collection("Database")>
 Public Class PropertyTemplatesTests
+    Inherits TCTransactionCheck
 
     <Fact>
     Public Sub PropertyCardHeadAndLinesAreSavedListedAndChanged()

@@ -1,5 +1,6 @@
 <Collection("Database")>
 Public Class TemplatesTests
+    Inherits TCTransactionCheck
 
     <Fact>
     Public Sub FireNOCIsSavedReadBackAndChanged()
@@ -239,8 +240,8 @@ Public Class TemplatesTests
         Dim oCard As New NTPropertyCard With {.ProposalID = 7011, .CardCount = 1}
         oCard.Save()
         Assert.Equal(0, oCard.CreateNTPropertyCardAttornyDetails(7011, "Holder", "Owner", Double.NaN, "R/1", 1))
-        Dim bBegan As Boolean = RALNETEC.DataAccess.BeginTrans("DataSource")
-        RALNETEC.DataAccess.RollBackTrans(bBegan, "DataSource")
+        Dim bBegan As Boolean = RALNETEC.DataAccess.BeginTrans("TCDataSource")
+        RALNETEC.DataAccess.RollBackTrans(bBegan, "TCDataSource")
         Assert.True(bBegan)
 
         Call New LORRETORChallanNew With {.ProposalId = 7011, .TotalChallanAmount = Double.NaN}.UpdateChallan()
