@@ -164,13 +164,15 @@ Public Class CALRERABudgetChallanDetails
 
     End Sub
 
+    ''' <summary>Removes the element keyed "ChallanId,BudgetID", as Contains finds it; True when one was removed.</summary>
     Public Function Remove(ByVal key As String) As Boolean
         ' Removes an element from the Items collection.
-        Dim bIsDefined As Boolean
+        Dim bIsDefined As Boolean = Contains(key)
         Try
             If bIsDefined Then
-                mAL.Remove(key)
+                mAL.RemoveAt(IndexOf(key))
             End If
+            Return bIsDefined
         Catch ex As Exception
             clsFunctions.ErrorLog(Date.Now, "SOR", "clsResGrops", "Remove", ex.Message)
             Return False
@@ -197,9 +199,17 @@ Public Class CALRERABudgetChallanDetails
         mAL.Clear()
     End Sub
 
+    ''' <summary>An element's key is its ChallanId and BudgetID with a comma between, such as "6101,6002".</summary>
     Public Overloads Function Contains(ByVal key As String) As Boolean
         ' Checks presence of an Item object in the Items collection.
-        Return mAL.Contains(key)
+        Return IndexOf(key) >= 0
+    End Function
+
+    Private Function IndexOf(ByVal key As String) As Integer
+        For i As Integer = 0 To mAL.Count - 1
+            If mAL(i).ChallanId & "," & mAL(i).BudgetID = key Then Return i
+        Next
+        Return -1
     End Function
 
     ''' <summary>

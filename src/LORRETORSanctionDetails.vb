@@ -163,7 +163,7 @@ Public Class LORRETORSanctionDetails
         Catch ex As Exception
             Call ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "LORRETORSanctionDetails", "GetSanctiondetails", ex.Message)
         Finally
-            lyDataset.Dispose()
+            If Not lyDataset Is Nothing Then lyDataset.Dispose()
             lyDataset = Nothing
         End Try
 

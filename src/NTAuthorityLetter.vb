@@ -106,9 +106,8 @@ Public Class NTAuthorityLetter
             sSql.Append(mbIsStampProper & ", ")
             sSql.Append(GetQuote(msLetterGivenBy, False) & ", ")
             sSql.Append(mlArchitectID & ", ")
-            ' GetQuote takes a String, so the Date is converted implicitly and its text follows
-            ' the current culture.
-            sSql.Append(GetQuote(mdAuthorityLetterDate, False) & ", ")
+            ' The Date goes to GetQuote as invariant text, month first, whatever the culture.
+            sSql.Append(GetQuote(mdAuthorityLetterDate.ToString(Globalization.CultureInfo.InvariantCulture), False) & ", ")
             sSql.Append(GetQuote(msAuthorityLetterRemarks, False) & ")")
 
             bIsTransPending = BeginTrans(TCDataSource)
@@ -193,7 +192,7 @@ Public Class NTAuthorityLetter
             sSql.Append("IsStampProper = ").Append(mbIsStampProper & ", ")
             sSql.Append("LetterGivenBy = ").Append(GetQuote(msLetterGivenBy, False) & ", ")
             sSql.Append("ArchitectID = ").Append(mlArchitectID & ", ")
-            sSql.Append("LetterDate = ").Append(GetQuote(mdAuthorityLetterDate, False) & ", ")
+            sSql.Append("LetterDate = ").Append(GetQuote(mdAuthorityLetterDate.ToString(Globalization.CultureInfo.InvariantCulture), False) & ", ")
             sSql.Append("LetterRemarks = ").Append(GetQuote(msAuthorityLetterRemarks, False))
             sSql.Append(" WHERE AuthorityLetterID  = ").Append(mlAuthorityLetterID)
 

@@ -155,8 +155,8 @@ Public Class NTBform
             ' current culture.
             sSql.Append(GetQuote(mdtBFormDate, False) & ", ")
             sSql.Append(GetQuote(msFinalPlotNo, False) & ", ")
-            ' The Double is written unquoted, in its current-culture text form.
-            sSql.Append(mdFinalPlotArea & ", ")
+            ' The Double is written unquoted, with a point before its decimals whatever the culture.
+            sSql.Append(mdFinalPlotArea.ToString(Globalization.CultureInfo.InvariantCulture) & ", ")
             sSql.Append(GetQuote(msTownPlanScheme, False) & ", ")
             sSql.Append(miIsBetterMentReq & ", ")
             sSql.Append(GetQuote(msChallanNo, False) & ", ")
@@ -253,7 +253,7 @@ Public Class NTBform
             sSql.Append("SET OutWordNo = ").Append(GetQuote(msOutWordNo, False) & ", ")
             sSql.Append("BFormDate = ").Append(GetQuote(mdtBFormDate, False) & ", ")
             sSql.Append("FinalPlotNo = ").Append(GetQuote(msFinalPlotNo, False) & ", ")
-            sSql.Append("FinalPlotArea = ").Append(mdFinalPlotArea & ", ")
+            sSql.Append("FinalPlotArea = ").Append(mdFinalPlotArea.ToString(Globalization.CultureInfo.InvariantCulture) & ", ")
             sSql.Append("TownPlanScheme = ").Append(GetQuote(msTownPlanScheme, False) & ", ")
             sSql.Append("IsBetterMentReq = ").Append(miIsBetterMentReq & ", ")
             sSql.Append("ChallanNo = ").Append(GetQuote(msChallanNo, False) & ", ")

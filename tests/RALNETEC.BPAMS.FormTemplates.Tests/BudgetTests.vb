@@ -98,6 +98,13 @@ Public Class BudgetTests
         oList.GetAllChallans(6101)
         Assert.Equal(1, oList.Count)
         Assert.Equal(6002L, oList(0).BudgetID)
+
+        ' A line of the list is found and removed by its key "ChallanId,BudgetID".
+        Assert.False(oList.Contains("6101,6001"))
+        Assert.False(oList.Remove("6101,6001"))
+        Assert.True(oList.Contains("6101,6002"))
+        Assert.True(oList.Remove("6101,6002"))
+        Assert.Equal(0, oList.Count)
     End Sub
 
     <Fact>

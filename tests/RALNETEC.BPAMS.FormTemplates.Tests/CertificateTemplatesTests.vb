@@ -48,6 +48,17 @@ Public Class CertificateTemplatesTests
         oRead.IsStampProper = 0
         oRead.Save()
         Assert.Equal(CByte(0), New NTAuthorityLetter().GetNTAuthorityLetterByID(8003, lID).IsStampProper)
+
+        ' Under a day-first culture the letter keeps its date, saved and changed.
+        UnderCulture(Sub(oCulture) oCulture.DateTimeFormat.ShortDatePattern = "dd/MM/yyyy",
+            Sub()
+                oRead = New NTAuthorityLetter With {.ProposalID = 8010, .AuthorityLetterDate = #7/8/2026#}
+                lID = oRead.Save()
+                Assert.Equal(#7/8/2026#, New NTAuthorityLetter().GetNTAuthorityLetterByID(8010, lID).AuthorityLetterDate)
+                oRead.AuthorityLetterDate = #7/9/2026#
+                oRead.Save()
+            End Sub)
+        Assert.Equal(#7/9/2026#, New NTAuthorityLetter().GetNTAuthorityLetterByID(8010, lID).AuthorityLetterDate)
     End Sub
 
     <Fact>

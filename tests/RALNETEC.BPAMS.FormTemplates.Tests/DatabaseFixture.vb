@@ -27,3 +27,18 @@ Public MustInherit Class TCTransactionCheck
         Assert.True(bBegan, "A transaction was left open on TCDataSource.")
     End Sub
 End Class
+
+Public Module Cultures
+    ''' <summary>Runs poAction under a copy of the invariant culture that poChange has altered.</summary>
+    Public Sub UnderCulture(ByVal poChange As Action(Of Globalization.CultureInfo), ByVal poAction As Action)
+        Dim oCulture As Globalization.CultureInfo = CType(Globalization.CultureInfo.InvariantCulture.Clone(), Globalization.CultureInfo)
+        poChange(oCulture)
+        Dim oOld As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = oCulture
+        Try
+            poAction()
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = oOld
+        End Try
+    End Sub
+End Module

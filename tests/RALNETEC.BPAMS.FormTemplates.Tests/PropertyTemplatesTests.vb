@@ -188,6 +188,17 @@ Public Class PropertyTemplatesTests
         oRead = New NTBform().GetNTBFormByID(7541, lID)
         Assert.Equal("OW/8", oRead.OutWordNo)
         Assert.Equal(2, oRead.IsBetterMentReq)
+
+        ' A culture with a decimal comma still writes the area with a point.
+        UnderCulture(Sub(oCulture) oCulture.NumberFormat.NumberDecimalSeparator = ",",
+            Sub()
+                Dim oComma As New NTBform With {.ProposalID = 7542, .BFormDate = #1/15/2026#, .FinalPlotArea = 610.35, .ChallanDate = #1/20/2026#}
+                lID = oComma.Save()
+                Assert.Equal(610.35, New NTBform().GetNTBFormByID(7542, lID).FinalPlotArea)
+                oComma.FinalPlotArea = 620.45
+                oComma.Save()
+            End Sub)
+        Assert.Equal(620.45, New NTBform().GetNTBFormByID(7542, lID).FinalPlotArea)
     End Sub
 
 End Class

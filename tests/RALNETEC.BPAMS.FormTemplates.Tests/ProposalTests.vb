@@ -120,6 +120,8 @@ Public Class ProposalTests
             Dim oSanction As New LORRETORSanctionDetails With {.CCNo = "Keep"}
             oSanction.GetSanctionDetailsRecord(1, 4999)
             Assert.Equal("Keep", oSanction.CCNo)
+            oSanction.GetSanctionDetailsRecord(2, 4999) ' flag 2 builds no condition, so the query itself fails
+            Assert.Equal("Keep", oSanction.CCNo)
         Finally
             Console.SetError(oError)
         End Try
