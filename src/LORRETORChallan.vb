@@ -34,10 +34,9 @@ Public Class LORRETORChallan
     Private mdtCreatedOn As Date = Today
     Private mdtLastModified As Date = Today
     ''' <summary>
-    ''' Unless set, PaymentDate is saved as today, which the query counts as paid because it is not
-    ''' 01/01/1900.
+    ''' Unless set, PaymentDate is saved as 01/01/1900, which the query counts as unpaid.
     ''' </summary>
-    Private mdtPaymentDate As Date = Today
+    Private mdtPaymentDate As Date = #1/1/1900#
     Private mdTotalChallanAmount As Double = 0
     Private mdTotalRadaRodaCharges As Double = 0
     Public Property TotalRadaRodaCharges() As Double
@@ -297,7 +296,8 @@ Public Class LORRETORChallan
 
     ''' <summary>
     ''' Rewrites every header column of the row matching ChallanId, then updates the detail lines,
-    ''' all in one transaction that is rolled back on any error.
+    ''' all in one transaction that is rolled back on any error. Returns True, or False after a
+    ''' rollback.
     ''' </summary>
     Public Function UpdateLORRETORChallan()
         Dim bIsBeginTrans As Boolean
@@ -339,10 +339,12 @@ Public Class LORRETORChallan
             End If
 
             CommitTrans(True, "DataSource")
+            UpdateLORRETORChallan = True
 
         Catch ex As Exception
             RollBackTrans(True, "DataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "LORRETORChallan", "UpdateLORRETORChallan", ex.Message)
+            UpdateLORRETORChallan = False
         Finally
 
         End Try

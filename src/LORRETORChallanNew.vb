@@ -389,8 +389,9 @@ Public Class LORRETORChallanNew
             'Get data from the persistence layer
             oDS = GetData(sSQL, "", Nothing, "DataSource")
 
-            'Initialize this object from the first row
+            'Initialize this object from the first row; Nothing after an error tells the caller none was loaded
             Call Ini_LORRETORChallan(oDS.Tables(0).Rows(0))
+            Return Me
 
         Catch oExcep As Exception
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "LORRETORChallanNew", "GetLORRETORChallan", oExcep.Message)
@@ -465,10 +466,12 @@ Public Class LORRETORChallanNew
 
             'Make changes to the persistence layer
             CommitTrans(True, "DataSource")
+            Return True
 
         Catch oExcep As Exception
             Call RollBackTrans(bTrnStarted, "DataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "LORRETORChallanNew", "UpdateLORRETORChallan", oExcep.Message)
+            Return False
         End Try
 
     End Function

@@ -79,6 +79,10 @@ Public Class ChallanTests
         Assert.Equal(40.45, oRead.Amount1)
         Assert.Equal("9103@@Rada", oRead.RadaRodaComboHead)
         Assert.Equal(40, oRead.RadaRodaComboCharges)
+
+        ' So is a slip whose PaymentDate is never set.
+        Assert.True(New LORRETORChallan With {.ProposalID = 5001, .ChallanType = "RC", .ChallanDate = #3/1/2026#, .DepartmentType = "BP"}.CreateLORRETORChallan() > 0)
+        Assert.Equal(1, Find(5001, "RC", 0))
     End Sub
 
     <Fact>
@@ -145,7 +149,7 @@ Public Class ChallanTests
         oPay.PaymentDate = #3/4/2026#
         oPay.PaymentMode = "DD"
         oPay.BankName = "State Bank"
-        oPay.UpdateLORRETORChallan()
+        Assert.True(oPay.UpdateLORRETORChallan())
 
         Assert.Equal(0, Find(5005, "NC", 0))
         Assert.Equal(1, Find(5005, "NC", 1))
@@ -154,6 +158,10 @@ Public Class ChallanTests
         Assert.Equal("DD", moFound.PaymentMode)
         Assert.Equal("State Bank", moFound.BankName)
         Assert.Equal("500,60,", HeaderFees(oSlip.ChallanID))
+
+        ' A failing update says so.
+        oPay.TotalChallanAmount = Double.NaN
+        Assert.False(oPay.UpdateLORRETORChallan())
     End Sub
 
     <Fact>
@@ -168,7 +176,7 @@ Public Class ChallanTests
 
         oNew.PaymentDate = #3/3/2026#
         oNew.BankName = "Union Bank"
-        oNew.UpdateChallan()
+        Assert.True(oNew.UpdateChallan())
         Assert.Equal(1, Find(5006, "GNC", 1))
         Assert.Equal("Union Bank", moFound.BankName)
         Assert.Equal(#3/3/2026#, moFound.PaymentDate)

@@ -244,7 +244,7 @@ Public Class TemplatesTests
         RALNETEC.DataAccess.RollBackTrans(bBegan, "TCDataSource")
         Assert.True(bBegan)
 
-        Call New LORRETORChallanNew With {.ProposalId = 7011, .TotalChallanAmount = Double.NaN}.UpdateChallan()
+        Assert.False(New LORRETORChallanNew With {.ProposalId = 7011, .TotalChallanAmount = Double.NaN}.UpdateChallan())
         bBegan = RALNETEC.DataAccess.BeginTrans("DataSource")
         RALNETEC.DataAccess.RollBackTrans(bBegan, "DataSource")
         Assert.True(bBegan)
