@@ -271,7 +271,8 @@ Public Class NTDemarcation
             lsSql.Append("UPDATE NT_DemarcationDetails ") _
                 .Append("SET MeasurementRegNo = ").Append(clsFunctions.GetQuote(MeasurementRegNo, False)).Append(", ") _
                 .Append("MeasurementDate = ").Append(clsFunctions.GetQuote(MeasurementDate, False)) _
-                .Append(" WHERE DemarcationID = ").Append(mlDemarcationID)
+                .Append(" WHERE DemarcationID = ").Append(mlDemarcationID) _
+                .Append(" AND MeasurementRegNo = ").Append(clsFunctions.GetQuote(MeasurementRegNo, False))
 
             lbTransaction = clsDataAccessFunctions.BeginTrans("TCDataSource")
             clsDataAccessFunctions.UpdateData(lsSql.ToString _

@@ -321,7 +321,8 @@ Public Class NTExtract
                        .Append("Encumbrances = ").Append(clsFunctions.GetQuote(Encumbrances, False) & ", ") _
                        .Append("BIChecked = ").Append(BIChecked) _
                     .Append(" WHERE ExtractID = ").Append(mlExtractID) _
-                    .Append(" AND ProposalID = ").Append(ProposalID)
+                    .Append(" AND ProposalID = ").Append(ProposalID) _
+                    .Append(" AND OwnerName = ").Append(clsFunctions.GetQuote(OwnerName, False))
 
 
             lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
@@ -400,7 +401,8 @@ Public Class NTExtract
                        .Append("PAHSigned = ").Append(PAHSigned & ", ") _
                        .Append("BIChecked = ").Append(BIChecked) _
                     .Append(" WHERE ExtractID = ").Append(mlExtractID) _
-                    .Append(" AND ProposalID = ").Append(ProposalID)
+                    .Append(" AND ProposalID = ").Append(ProposalID) _
+                    .Append(" AND HolderName = ").Append(clsFunctions.GetQuote(HolderName, False))
 
             lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
             clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
@@ -480,7 +482,9 @@ Public Class NTExtract
                        .Append("RegNo = ").Append(clsFunctions.GetQuote(RegNo, False) & ", ") _
                        .Append("BIChecked = ").Append(BIChecked) _
                     .Append(" WHERE ExtractID = ").Append(mlExtractID) _
-                    .Append(" AND ProposalID = ").Append(ProposalID)
+                    .Append(" AND ProposalID = ").Append(ProposalID) _
+                    .Append(" AND HolderName = ").Append(clsFunctions.GetQuote(HolderName, False)) _
+                    .Append(" AND GivenByName = ").Append(clsFunctions.GetQuote(GivenByName, False))
 
 
             lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")

@@ -242,10 +242,8 @@ Public Class NTPropertyCard
         Dim lsSQL As New StringBuilder
         Dim lbTransactionOn As Boolean
         Try
-            ' CardNo is written, not matched on. The WHERE uses only CardID and ProposalID, so
-            ' every detail row of this card and proposal gets these values, including the same
-            ' CardNo.
-            lsSQL.Append("UPDATE NT_PropCardDetails ").Append("SET CardNo = ").Append(CardNo & ", ").Append("SurveyNo = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(SurveyNo) & ", ").Append("SheetNo = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(SheetNo) & ", ").Append("CardDate = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(CardDate) & ", ").Append("OwnerCount = ").Append(OwnerCount & ", ").Append("CumulativeArea = ").Append(CumulativeArea & ", ").Append("AreaDivision = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(AreaDivision) & ", ").Append("AreaGroupCount = ").Append(AreaGroupCount & ", ").Append("PAHCount = ").Append(PAHCount & ", ").Append("PAHGroupCount = ").Append(PAHGroupCount & ", ").Append("BIChecked = ").Append(BIChecked).Append(" WHERE CardID = ").Append(mlCardID).Append(" AND ProposalID = ").Append(ProposalID)
+            ' CardNo picks out the detail row of this card and proposal that gets these values.
+            lsSQL.Append("UPDATE NT_PropCardDetails ").Append("SET CardNo = ").Append(CardNo & ", ").Append("SurveyNo = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(SurveyNo) & ", ").Append("SheetNo = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(SheetNo) & ", ").Append("CardDate = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(CardDate) & ", ").Append("OwnerCount = ").Append(OwnerCount & ", ").Append("CumulativeArea = ").Append(CumulativeArea & ", ").Append("AreaDivision = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(AreaDivision) & ", ").Append("AreaGroupCount = ").Append(AreaGroupCount & ", ").Append("PAHCount = ").Append(PAHCount & ", ").Append("PAHGroupCount = ").Append(PAHGroupCount & ", ").Append("BIChecked = ").Append(BIChecked).Append(" WHERE CardID = ").Append(mlCardID).Append(" AND ProposalID = ").Append(ProposalID).Append(" AND CardNo = ").Append(CardNo)
 
             lbTransactionOn = RALNETEC.DataAccess.clsDataAccessFunctions.BeginTrans("TCDataSource")
             RALNETEC.DataAccess.clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
@@ -320,10 +318,10 @@ Public Class NTPropertyCard
         Dim lbTransactionOn As Boolean
         Try
             lsSQL.Append("UPDATE NT_PropCardOwnerDetails ").Append("SET OwnerName = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(OwnerName) & ", ").Append("IsProposer = ").Append(IsProposer & ", ").Append("IndivisualArea = ").Append(IndivisualArea & ", ").Append("OwnerGroupNo = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(OwnerGroupNo) & ", ").Append("OwnerSignStatus = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(OwnerSignStatus) & ", ").Append("Encumbrances = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(Encumbrances) & ", ").Append("OwnerType = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(OwnerType) & ", ").Append("BIChecked = ").Append(BIChecked)
-            ' No column here picks out a single owner. Every owner row with this CardID and
-            ' ProposalID receives the same values.
+            ' OwnerName picks out the owner row of this CardID and ProposalID that gets the values.
             lsSQL.Append(" WHERE CardID = ").Append(mlCardID)
             lsSQL.Append(" AND ProposalID = ").Append(ProposalID)
+            lsSQL.Append(" AND OwnerName = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(OwnerName))
 
             lbTransactionOn = RALNETEC.DataAccess.clsDataAccessFunctions.BeginTrans("TCDataSource")
             RALNETEC.DataAccess.clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
@@ -387,9 +385,8 @@ Public Class NTPropertyCard
         Dim lsSQL As New StringBuilder
         Dim lbTransactionOn As Boolean
         Try
-            ' As with owners, every attorney group row with this CardID and ProposalID receives
-            ' the same values.
-            lsSQL.Append("UPDATE NT_PropCardAttorGrpDetails ").Append("SET HolderName = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(HolderName) & ", ").Append("GroupNo = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(GroupNo) & ", ").Append("PAHSigned = ").Append(PAHSigned & ", ").Append("BIChecked = ").Append(BIChecked).Append(" WHERE CardID = ").Append(mlCardID).Append(" AND ProposalID = ").Append(ProposalID)
+            ' HolderName picks out the attorney group row of this CardID and ProposalID.
+            lsSQL.Append("UPDATE NT_PropCardAttorGrpDetails ").Append("SET HolderName = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(HolderName) & ", ").Append("GroupNo = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(GroupNo) & ", ").Append("PAHSigned = ").Append(PAHSigned & ", ").Append("BIChecked = ").Append(BIChecked).Append(" WHERE CardID = ").Append(mlCardID).Append(" AND ProposalID = ").Append(ProposalID).Append(" AND HolderName = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(HolderName))
 
             lbTransactionOn = RALNETEC.DataAccess.clsDataAccessFunctions.BeginTrans("TCDataSource")
             RALNETEC.DataAccess.clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
@@ -455,8 +452,8 @@ Public Class NTPropertyCard
         Dim lsSQL As New StringBuilder
         Dim lbTransactionOn As Boolean
         Try
-            ' Every attorney row with this CardID and ProposalID receives the same values.
-            lsSQL.Append("UPDATE NT_PropCardAttorDetails ").Append("SET HolderName = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(HolderName) & ", ").Append("GivenByName = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(GivenByName) & ", ").Append("Area = ").Append(Area & ", ").Append("RegNo = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(RegNo) & ", ").Append("BIChecked = ").Append(BIChecked).Append(" WHERE CardID = ").Append(mlCardID).Append(" AND ProposalID = ").Append(ProposalID)
+            ' HolderName and GivenByName pick out the attorney row of this CardID and ProposalID.
+            lsSQL.Append("UPDATE NT_PropCardAttorDetails ").Append("SET HolderName = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(HolderName) & ", ").Append("GivenByName = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(GivenByName) & ", ").Append("Area = ").Append(Area & ", ").Append("RegNo = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(RegNo) & ", ").Append("BIChecked = ").Append(BIChecked).Append(" WHERE CardID = ").Append(mlCardID).Append(" AND ProposalID = ").Append(ProposalID).Append(" AND HolderName = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(HolderName)).Append(" AND GivenByName = ").Append(RALNETEC.DataAccess.clsFunctions.GetQuote(GivenByName))
 
             lbTransactionOn = RALNETEC.DataAccess.clsDataAccessFunctions.BeginTrans("TCDataSource")
             RALNETEC.DataAccess.clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")

@@ -23,6 +23,7 @@ Public Class PropertyTemplatesTests
         Assert.True(oRead.CreateNTPropertyCardOwnershipDetails(7501, "Asha Rao", 1, 625.35, "G1", "Signed", "None", "Person", 1) > 0)
         Assert.True(oRead.CreateNTPropertyCardAttornyGroupDetails(7501, "Ravi Shah", "G1", 1, 0) > 0)
         Assert.True(oRead.CreateNTPropertyCardAttornyDetails(7501, "Ravi Shah", "Asha Rao", 625.35, "R/9", 1) > 0)
+        oRead.CreateNTPropertyCardAttornyDetails(7501, "Ravi Shah", "Mohan Rao", 300, "R/11", 1)
 
         Dim oRow As DataRow = oRead.GetNTPropertyCardDetailsByID(lID, 7501, 1).Rows(0)
         Assert.Equal("S/12", oRow("SurveyNo"))
@@ -38,8 +39,9 @@ Public Class PropertyTemplatesTests
 
         oRead.UpdateNTPropertyCardAttornyDetails(7501, "Ravi Shah", "Asha Rao", 600, "R/10", 0)
         Dim oAttorneys As DataTable = oRead.GetNTPropertyCardAttornyDetailsByID(lID, 7501)
-        Assert.Equal(1, oAttorneys.Rows.Count)
+        Assert.Equal(2, oAttorneys.Rows.Count)
         Assert.Equal("R/10", oAttorneys.Rows(0)("RegNo"))
+        Assert.Equal("R/11", oAttorneys.Rows(1)("RegNo")) ' the holder's other attorney stays
         Assert.Equal(600.0, oAttorneys.Rows(0)("Area"))
         Assert.Equal(0L, oAttorneys.Rows(0)("BIChecked"))
     End Sub
@@ -89,6 +91,9 @@ Public Class PropertyTemplatesTests
         Assert.True(oRead.CreateNTExtractOwnershipDetails(7511, "Meena Patil", 1, 410.45, "G2", "Signed", "Loan", 1) > 0)
         Assert.True(oRead.CreateNTExtractAttornyGroupDetails(7511, "Kiran Joshi", "G2", 1, 1) > 0)
         Assert.True(oRead.CreateNTExtractAttornyDetails(7511, "Kiran Joshi", "Meena Patil", 410.45, "R/5", 1) > 0)
+        oRead.CreateNTExtractOwnershipDetails(7511, "Raj Patil", 0, 90, "G4", "Signed", "None", 1)
+        oRead.CreateNTExtractAttornyGroupDetails(7511, "Asha Kale", "G4", 1, 1)
+        oRead.CreateNTExtractAttornyDetails(7511, "Kiran Joshi", "Raj Patil", 90, "R/7", 1)
 
         oRead.UpdateNTExtractDetails(7511, 2, "S/4A", "H/2", #3/4/2024#, "Class II", 2, 95.55, "Half", 1, 1, 0)
         Dim oLines As DataTable = oRead.GetNTExtractDetailsByID(lID, 7511)
@@ -109,6 +114,10 @@ Public Class PropertyTemplatesTests
         Assert.Equal(0L, oRow("IsProposer"))
         Assert.Equal("G3", oRead.GetNTExtractAttornyGroupDetailsByID(lID, 7511).Rows(0)("GroupNo"))
         Assert.Equal("R/6", oRead.GetNTExtractAttornyDetailsByID(lID, 7511).Rows(0)("RegNo"))
+        ' The extract's other owner, group and attorney keep their values.
+        Assert.Equal("Signed", oRead.GetNTExtractOwnershipDetailsByID(lID, 7511).Rows(1)("OwnerGroupStatus"))
+        Assert.Equal("G4", oRead.GetNTExtractAttornyGroupDetailsByID(lID, 7511).Rows(1)("GroupNo"))
+        Assert.Equal("R/7", oRead.GetNTExtractAttornyDetailsByID(lID, 7511).Rows(1)("RegNo"))
     End Sub
 
     <Fact>

@@ -49,6 +49,7 @@ Public Class TemplatesTests
         Dim lID As Long = oHead.Save()
         Assert.True(lID > 0)
         Assert.True(oHead.CreateNTDemarcationDetails("MR/7", #2/12/2026#) > 0)
+        oHead.CreateNTDemarcationDetails("MR/9", #2/14/2026#)
 
         Dim oRead As NTDemarcation = New NTDemarcation().GetNTDemarcationHeadByID(7003, lID)
         Assert.Equal(lID, oRead.DemarcationID)
@@ -56,19 +57,20 @@ Public Class TemplatesTests
         Assert.Equal(#2/10/2026#, oRead.SubmissionDate)
         Assert.Equal("East side", oRead.DemarcationRemarks)
         Dim oLines As DataTable = oRead.GetNTDemarcationDetailsByID(lID)
-        Assert.Equal({"MR/7"}, Texts(oLines, "MeasurementRegNo"))
+        Assert.Equal({"MR/7", "MR/9"}, Texts(oLines, "MeasurementRegNo"))
         Assert.Equal(#2/12/2026#, CDate(oLines.Rows(0)("MeasurementDate")))
 
         oRead.NoOfDemarcations = 2
         oRead.SubmissionDate = #2/11/2026#
         oRead.Save()
-        oRead.UpdateNTDemarcationDetails("MR/8", #2/13/2026#)
+        oRead.UpdateNTDemarcationDetails("MR/7", #2/13/2026#) ' the register number picks the line
         Dim oAgain As NTDemarcation = New NTDemarcation().GetNTDemarcationHeadByID(7003, lID)
         Assert.Equal(2L, oAgain.NoOfDemarcations)
         Assert.Equal(#2/11/2026#, oAgain.SubmissionDate)
         oLines = oAgain.GetNTDemarcationDetailsByID(lID)
-        Assert.Equal({"MR/8"}, Texts(oLines, "MeasurementRegNo"))
+        Assert.Equal({"MR/7", "MR/9"}, Texts(oLines, "MeasurementRegNo"))
         Assert.Equal(#2/13/2026#, CDate(oLines.Rows(0)("MeasurementDate")))
+        Assert.Equal(#2/14/2026#, CDate(oLines.Rows(1)("MeasurementDate")))
     End Sub
 
     <Fact>
