@@ -77,8 +77,8 @@ Public Class LORRETORBudgetChallanDetailsNew
     End Function
 
     ''' <summary>
-    ''' Loads the first row matching the flag condition into this object. If no row matches, Rows(0)
-    ''' throws and the error is logged.
+    ''' Loads the first row matching the flag condition into this object, and returns the matching
+    ''' rows with their count in pvCNT. If no row matches, Rows(0) throws and the error is logged.
     ''' </summary>
     Public Function GetBudgetDetails(ByVal plFlag As Long, ByRef pvCNT As Integer, ByVal ParamArray pvFlagValue() As Object) As DataTable
         Dim lstrSQL As String
@@ -88,6 +88,8 @@ Public Class LORRETORBudgetChallanDetailsNew
             lstrSQL = lstrSQL & " From BPPMC_ChallanBudgetDetails WHERE " & _
                       GetBudgetDetailsSQLCondition(plFlag, pvFlagValue)
             lDataSet = GetData(lstrSQL, "", Nothing, "DataSource")
+            pvCNT = lDataSet.Tables(0).Rows.Count
+            GetBudgetDetails = lDataSet.Tables(0)
             Ini_LORRETORBudgetChallanDetails(lDataSet.Tables(0).Rows(0))
         Catch ex As Exception
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "LORRETORBudgetChallanDetailsNew", "GetBudgetDetails", ex.Message)

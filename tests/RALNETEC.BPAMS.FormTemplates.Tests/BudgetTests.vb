@@ -24,7 +24,9 @@ Public Class BudgetTests
         Dim oLine As New LORRETORBudgetChallanDetailsNew With {.ChallanID = 6001, .BudgetID = 6010, .Amount = 150.35}
         Assert.Equal(6001L, oLine.CreateBudgetDetails())
         Dim oRead As New LORRETORBudgetChallanDetailsNew
-        oRead.GetBudgetDetails(1, 0, 6010, 6001)
+        Dim iCount As Integer
+        Assert.Equal(150.35, CDbl(oRead.GetBudgetDetails(1, iCount, 6010, 6001).Rows(0)("Amount")))
+        Assert.Equal(1, iCount)
         Assert.Equal(150.35, oRead.Amount)
 
         oRead.Amount = 175

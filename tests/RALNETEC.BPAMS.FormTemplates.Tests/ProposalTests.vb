@@ -150,6 +150,8 @@ Public Class ProposalTests
         Assert.Equal("  AND InwardDate  BETWEEN  '2026-01-01' AND '2026-01-31'" & vbNewLine,
             clsEnums.GetDateRangeFilteration(#1/1/2026#, #1/31/2026#, "InwardDate"))
         Assert.Equal("", clsEnums.GetDateRangeFilteration(#1/1/1900#, #1/1/1900#, "InwardDate"))
+        Assert.Equal("  AND InwardDate  BETWEEN  '2026-01-01' AND  Date(GetDate()) " & vbNewLine,
+            clsEnums.GetDateRangeFilteration(#1/1/2026#, #1/1/1900#, "InwardDate"))
     End Sub
 
 End Class
