@@ -641,11 +641,11 @@ Public Class LORRETORProposal
 
                 clsDataAccessFunctions.AddData(sSql, "ClassIdentity", "DataSource")
             Else
-                lNextId = oDataTable.Rows(0)(0) + 1
-
-                sSql = "UPDATE ClassIdentity SET Id = " & lNextId & _
+                ' The counter is raised where it is stored and read back, as GetNextID does.
+                sSql = "UPDATE ClassIdentity SET Id = Id + 1" & _
                         " WHERE TableName = " & clsFunctions.GetQuote(psTableName, False)
                 clsDataAccessFunctions.UpdateData(sSql, "DataSource")
+                lNextId = clsDataAccessFunctions.GetData("SELECT Id FROM ClassIdentity WHERE TableName = @TableName", "", New Dictionary(Of String, Object) From {{"@TableName", psTableName}}, "DataSource").Tables(0).Rows(0)(0)
             End If
             GetNextId = lNextId
         Catch objException As Exception

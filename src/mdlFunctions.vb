@@ -41,11 +41,12 @@ Module mdlFunctions
 
                 AddData(sSql, "ClassIdentity", "DataSource")
             Else
-                ' A stored Id of 41 returns 42 and writes 42 back.
-                lNextId = dt.Rows(0).Item(0) + 1
-                sSql = "UPDATE ClassIdentity SET Id = " & lNextId & " WHERE " & _
+                ' A stored Id of 41 is raised to 42 where it is stored, and 42 is read back, so a
+                ' second caller's update waits for the first caller's transaction and gets 43.
+                sSql = "UPDATE ClassIdentity SET Id = Id + 1 WHERE " & _
                         "TableName = " & RALNETEC.DataAccess.clsFunctions.GetQuote(psTableName, False)
                 UpdateData(sSql, "DataSource")
+                lNextId = GetData("SELECT Id FROM ClassIdentity WHERE TableName = @TableName", "", New Dictionary(Of String, Object) From {{"@TableName", psTableName}}, "DataSource").Tables(0).Rows(0)(0)
 
             End If
             GetNextID = lNextId
