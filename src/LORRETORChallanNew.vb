@@ -342,8 +342,8 @@ Public Class LORRETORChallanNew
                 pdtFromDate = "01/01/1900"
             End If
 
-            If Len(Trim(pdtToDate)) = 0 Then
-                pdtFromDate = Today
+            If pdtToDate = #1/1/1900# Then
+                pdtToDate = Today
             End If
 
             If mlProposalID = 0 And psChallanType = "ALL" And psChallanNo = "ALL" Then
