@@ -56,11 +56,11 @@ Public Class LORRETORBudgetChallanDetails
     ''' </summary>
     Public Function CreateBudgetChallanDetails() As Int64
 
-        Dim llngTransactionID As Boolean
+        Dim lbTransBegun As Boolean
         Dim lstrSQL As String
         Dim llngRowsAffected As Int64
         Try
-            llngTransactionID = BeginTrans("DataSource")
+            lbTransBegun = BeginTrans("DataSource")
             lstrSQL = " Insert Into BPPMC_ChallanBudgetDetails (ValueID, ChallanID ,BudgetID,Amount "
             lstrSQL = lstrSQL & ")" & vbCrLf & "VALUES(" & Me.mlValueID & ", " & Me.mlChallanID & "," & _
             Me.mlBudgetID & "," & Me.mdAmount
@@ -68,10 +68,10 @@ Public Class LORRETORBudgetChallanDetails
 
             llngRowsAffected = AddData(lstrSQL, "BPPMC_IdentityTable", "DataSource")
 
-            CommitTrans(llngTransactionID, "DataSource")
+            CommitTrans(lbTransBegun, "DataSource")
             CreateBudgetChallanDetails = Me.mlChallanID
         Catch ex As Exception
-            RollBackTrans(llngTransactionID, "DataSource")
+            RollBackTrans(lbTransBegun, "DataSource")
             CreateBudgetChallanDetails = 0
         Finally
         End Try
@@ -126,11 +126,11 @@ Public Class LORRETORBudgetChallanDetails
     ''' before calling.
     ''' </summary>
     Public Function UpdateBudgetChallanDetails()
-        Dim llngTransactionID As Boolean
+        Dim lbTransBegun As Boolean
         Dim lstrSQL As String
         Dim llngRowsAffected As Int64
         Try
-            llngTransactionID = BeginTrans("DataSource")
+            lbTransBegun = BeginTrans("DataSource")
             lstrSQL = "UPDATE BPPMC_ChallanBudgetDetails SET "
             lstrSQL = lstrSQL & " BudgetID = " & _
                                 Me.mlBudgetID & _
@@ -138,9 +138,9 @@ Public Class LORRETORBudgetChallanDetails
             lstrSQL = lstrSQL & " WHERE ValueID = " & Me.mlValueID & _
                                  " AND ChallanID = " & Me.mlChallanID
             llngRowsAffected = UpdateData(lstrSQL, "DataSource")
-            CommitTrans(llngTransactionID, "DataSource")
+            CommitTrans(lbTransBegun, "DataSource")
         Catch ex As Exception
-            RollBackTrans(llngTransactionID, "DataSource")
+            RollBackTrans(lbTransBegun, "DataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "LORRETORBudgetChallanDetails", "UpdateBudgetDetails", ex.Message)
         Finally
         End Try

@@ -123,19 +123,19 @@ Public Class LORRETORBudgetChallanDetailsNew
     ''' Only Amount changes, and BudgetID with ChallanID select the rows to update.
     ''' </summary>
     Public Function UpdateBudgetDetails()
-        Dim llngTransactionID As Boolean
+        Dim lbTransBegun As Boolean
         Dim lstrSQL As String
         Dim llngRowsAffected As Int64
         Try
-            llngTransactionID = BeginTrans("DataSource")
+            lbTransBegun = BeginTrans("DataSource")
             lstrSQL = "UPDATE BPPMC_ChallanBudgetDetails SET "
             lstrSQL = lstrSQL & " Amount  =  " & Me.mdAmount
 
             lstrSQL = lstrSQL & " WHERE BudgetID = " & Me.BudgetID & " AND ChallanID = " & Me.mlChallanID
             llngRowsAffected = UpdateData(lstrSQL, "DataSource")
-            CommitTrans(llngTransactionID, "DataSource")
+            CommitTrans(lbTransBegun, "DataSource")
         Catch ex As Exception
-            RollBackTrans(llngTransactionID, "DataSource")
+            RollBackTrans(lbTransBegun, "DataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "LORRETORBudgetChallanDetailsNew", "UpdateBudgetDetails", ex.Message)
         Finally
         End Try

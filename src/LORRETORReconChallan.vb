@@ -120,13 +120,13 @@ Public Class LORRETORReconChallan
     ''' caller sets it first. Returns that ChallanId on success and 0 after a rollback.
     ''' </summary>
     Public Function CreateReconciliationChallan()
-        Dim lbConnectionOpen As Boolean
+        Dim lbTransBegun As Boolean
         Dim lsSql As String
         Dim llResult As Long
         Try
             ' The flag from BeginTrans goes to both CommitTrans and RollBackTrans, so both paths
             ' must keep using this same variable.
-            lbConnectionOpen = BeginTrans("DataSource")
+            lbTransBegun = BeginTrans("DataSource")
             ' The column list and the VALUES list below pair up by position. Adding or moving a
             ' column means editing both lists in the same order.
             lsSql = "INSERT INTO BPPMC_ReconciliationChallan( [Sr.No], ChallanId, ProposalID, ChallanNo, PaymentMode, " & _
@@ -140,10 +140,10 @@ Public Class LORRETORReconChallan
                             GetQuote(mdtReconcileDate, False) & "," & GetQuote(msDeptType, False)
             lsSql = lsSql & ")" & vbCrLf
             AddData(lsSql, "BPPMC_IdentityTable", "DataSource")
-            CommitTrans(lbConnectionOpen, "DataSource")
+            CommitTrans(lbTransBegun, "DataSource")
             Return mlChallanId
         Catch ex As Exception
-            Call RollBackTrans(lbConnectionOpen, "DataSource")
+            Call RollBackTrans(lbTransBegun, "DataSource")
             CreateReconciliationChallan = 0
             Call ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "LORRETORReconciliationChallan ", "CreateReconiliationChallan", ex.Message)
         End Try
@@ -273,18 +273,18 @@ Public Class LORRETORReconChallan
     Public Function UpdateReconciliationChallan(ByVal plFlag As Long, ByVal ParamArray pvFlagValue() As Object)
 
         Dim lsSql As String
-        Dim lbConnectionOpen As Boolean
+        Dim lbTransBegun As Boolean
         Try
-            lbConnectionOpen = BeginTrans("DataSource")
+            lbTransBegun = BeginTrans("DataSource")
             lsSql = "UPDATE BPPMC_ReconciliationChallan SET "
             lsSql = lsSql & " ChallanId = " & mlChallanId & "," & vbCrLf & " ProposalID = " & mlProposalID & "," & vbCrLf & " ChallanNo = " & GetQuote(msChallanNo, False) & "," & vbCrLf & " PaymentMode = " & GetQuote(msPaymentMode, False) & "," & vbCrLf & " DraftChqNo = " & GetQuote(msDraftChqNo, False) & "," & vbCrLf & " BankName = " & GetQuote(msBankName, False) & "," & vbCrLf & " BranchName = " & GetQuote(msBranchName, False) & "," & vbCrLf & " ChallanAmount = " & mdChallanAmount & "," & vbCrLf & " PaymentDate = " & GetQuote(mdtPaymentDate, False) & "," & vbCrLf & " ReconcileDate = " & GetQuote(mdtReconcileDate, False) & "," & vbCrLf & " DeptType = " & GetQuote(msDeptType, False)
             ' Any other flag produces an empty condition, so the statement fails and is rolled
             ' back and logged.
             lsSql = lsSql & " WHERE " & GetReconcilitionChallanSQLCondition(plFlag, pvFlagValue)
             UpdateData(lsSql, "DataSource")
-            CommitTrans(lbConnectionOpen, "DataSource")
+            CommitTrans(lbTransBegun, "DataSource")
         Catch ex As Exception
-            Call RollBackTrans(lbConnectionOpen, "DataSource")
+            Call RollBackTrans(lbTransBegun, "DataSource")
             Call ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "LORRETORReconciliationChallan ", "UpdateReconiliationChallan", ex.Message)
         End Try
     End Function

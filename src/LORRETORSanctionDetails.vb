@@ -205,10 +205,10 @@ Public Class LORRETORSanctionDetails
     ''' </summary>
     Public Function UpdateSanctionDetails()
 
-        Dim lbConnectionOpen As Boolean
+        Dim lbTransBegun As Boolean
         Dim lsSql As String
         Try
-            lbConnectionOpen = BeginTrans("DataSource")
+            lbTransBegun = BeginTrans("DataSource")
             lsSql = "UPDATE BPPMC_TemplateSanctions " & _
             "SET "
 
@@ -231,9 +231,9 @@ Public Class LORRETORSanctionDetails
             lsSql = lsSql & " where ProposalID =" & mlProposalID
 
             UpdateData(lsSql, "DataSource")
-            CommitTrans(lbConnectionOpen, "DataSource")
+            CommitTrans(lbTransBegun, "DataSource")
         Catch ex As Exception
-            Call RollBackTrans(lbConnectionOpen, "DataSource")
+            Call RollBackTrans(lbTransBegun, "DataSource")
             Call ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "LORRETORSanctionDetails", "UpdateSanctionDetails", ex.Message)
         Finally
         End Try

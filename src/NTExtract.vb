@@ -48,7 +48,7 @@ Public Class NTExtract
 
     Private Function CreateNTExtractHead()
         Dim lsSQL As New System.Text.StringBuilder
-        Dim lbErrorInTrans As Boolean
+        Dim lbTransBegun As Boolean
         Dim lyofReportInTrans As Object
         Try
             'ExtractID, ProposalID, UtaraCount, ExtractRemarks
@@ -58,13 +58,13 @@ Public Class NTExtract
                         .Append(mbUtaraCount & ", ") _
                         .Append(clsFunctions.GetQuote(msExtractRemarks, False) & ")")
 
-            lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
+            lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
             mlExtractID = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_ExtractHead", "TCDataSource")
             lyofReportInTrans = mlExtractID
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
 
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             lyofReportInTrans = 0
             mlExtractID = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "CreateNTExtractHead", lexErr.Message)
@@ -113,7 +113,7 @@ Public Class NTExtract
 
     Private Function UpdateNTExtractHead()
         Dim lsSQL As New System.Text.StringBuilder
-        Dim lbErrorInTrans As Boolean
+        Dim lbTransBegun As Boolean
         Dim lyofReportInTrans As Object
 
         Try
@@ -123,11 +123,11 @@ Public Class NTExtract
                        .Append("ExtractRemarks = ").Append(clsFunctions.GetQuote(msExtractRemarks, False)) _
                     .Append(" WHERE ExtractID = " & mlExtractID)
 
-            lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
+            lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
             lyofReportInTrans = clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "UpdateNTExtractHead", lexErr.Message)
         End Try
         Return lyofReportInTrans
@@ -143,7 +143,7 @@ Public Class NTExtract
 
     Public Function CreateNTExtractDetails(ByVal ProposalID As Long, ByVal UtaraNo As Integer, ByVal SurveyNo As String, ByVal HissaNo As String, ByVal UtaraDate As Date, ByVal PossesionCategory As String, ByVal OwnerCount As Integer, ByVal UtaraArea As Double, ByVal AreaDivision As String, ByVal PAHCount As Integer, ByVal PAHGroupCount As Integer, ByVal BIChecked As Byte)
         Dim lsSQL As New System.Text.StringBuilder
-        Dim lbErrorInTrans As Boolean
+        Dim lbTransBegun As Boolean
         Dim lyofReportInTrans As Object
         Try
             'ExtractID, ProposalID
@@ -175,12 +175,12 @@ Public Class NTExtract
                                 .Append(PAHGroupCount & ", ") _
                                 .Append(BIChecked & ")")
 
-            lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
+            lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
             lyofReportInTrans = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_ExtractDetails", "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
 
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             lyofReportInTrans = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "CreateNTExtractDetails", lexErr.Message)
         End Try
@@ -216,7 +216,7 @@ Public Class NTExtract
 
     Public Function UpdateNTExtractDetails(ByVal ProposalID As Long, ByVal UtaraNo As Integer, ByVal SurveyNo As String, ByVal HissaNo As String, ByVal UtaraDate As Date, ByVal PossesionCategory As String, ByVal OwnerCount As Integer, ByVal UtaraArea As Double, ByVal AreaDivision As String, ByVal PAHCount As Integer, ByVal PAHGroupCount As Integer, ByVal BIChecked As Byte)
         Dim lsSQL As New System.Text.StringBuilder
-        Dim lbErrorInTrans As Boolean
+        Dim lbTransBegun As Boolean
         Dim lyofReportInTrans As Object
 
         Try
@@ -235,18 +235,18 @@ Public Class NTExtract
                     .Append(" AND ProposalID = ").Append(ProposalID) _
                     .Append(" AND UtaraNo = ").Append(UtaraNo)
 
-            lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
+            lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
             clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "UpdateNTExtractDetails", lexErr.Message)
         End Try
         Return lyofReportInTrans
     End Function
     Public Function CreateNTExtractOwnershipDetails(ByVal ProposalID As Long, ByVal OwnerName As String, ByVal IsProposer As Byte, ByVal IndivisualArea As Double, ByVal OwnerGroupNo As String, ByVal OwnerGroupStatus As String, ByVal Encumbrances As String, ByVal BIChecked As Byte)
         Dim lsSQL As New System.Text.StringBuilder
-        Dim lbErrorInTrans As Boolean
+        Dim lbTransBegun As Boolean
         Dim lyofReportInTrans As Object
         Try
             'ExtractID, ProposalID
@@ -270,12 +270,12 @@ Public Class NTExtract
                                 .Append(clsFunctions.GetQuote(Encumbrances, False) & ", ") _
                                 .Append(BIChecked & ")")
 
-            lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
+            lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
             lyofReportInTrans = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_ExtractOwnershipDetails", "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
 
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             lyofReportInTrans = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "CreateNTExtractOwnershipDetails", lexErr.Message)
         End Try
@@ -308,7 +308,7 @@ Public Class NTExtract
 
     Public Function UpdateNTExtractOwnershipDetails(ByVal ProposalID As Long, ByVal OwnerName As String, ByVal IsProposer As Byte, ByVal IndivisualArea As Double, ByVal OwnerGroupNo As String, ByVal OwnerGroupStatus As String, ByVal Encumbrances As String, ByVal BIChecked As Byte)
         Dim lsSQL As New System.Text.StringBuilder
-        Dim lbErrorInTrans As Boolean
+        Dim lbTransBegun As Boolean
         Dim lyofReportInTrans As Object
 
         Try
@@ -325,18 +325,18 @@ Public Class NTExtract
                     .Append(" AND OwnerName = ").Append(clsFunctions.GetQuote(OwnerName, False))
 
 
-            lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
+            lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
             clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "UpdateNTExtractOwnershipDetails", lexErr.Message)
         End Try
         Return lyofReportInTrans
     End Function
     Public Function CreateNTExtractAttornyGroupDetails(ByVal ProposalID As Long, ByVal HolderName As String, ByVal GroupNo As String, ByVal PAHSigned As Byte, ByVal BIChecked As Byte)
         Dim lsSQL As New System.Text.StringBuilder
-        Dim lbErrorInTrans As Boolean
+        Dim lbTransBegun As Boolean
         Dim lyofReportInTrans As Object
         Try
             'ExtractID, ProposalID
@@ -354,12 +354,12 @@ Public Class NTExtract
                                 .Append(PAHSigned & ", ") _
                                 .Append(BIChecked & ")")
 
-            lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
+            lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
             lyofReportInTrans = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_ExtractAttornyGroupDetails", "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
 
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             lyofReportInTrans = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "CreateNTExtractAttornyGroupDetails", lexErr.Message)
         End Try
@@ -391,7 +391,7 @@ Public Class NTExtract
 
     Public Function UpdateNTExtractAttornyGroupDetails(ByVal ProposalID As Long, ByVal HolderName As String, ByVal GroupNo As String, ByVal PAHSigned As Byte, ByVal BIChecked As Byte)
         Dim lsSQL As New System.Text.StringBuilder
-        Dim lbErrorInTrans As Boolean
+        Dim lbTransBegun As Boolean
         Dim lyofReportInTrans As Object
 
         Try
@@ -404,18 +404,18 @@ Public Class NTExtract
                     .Append(" AND ProposalID = ").Append(ProposalID) _
                     .Append(" AND HolderName = ").Append(clsFunctions.GetQuote(HolderName, False))
 
-            lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
+            lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
             clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "UpdateNTExtractAttornyGroupDetails", lexErr.Message)
         End Try
         Return lyofReportInTrans
     End Function
     Public Function CreateNTExtractAttornyDetails(ByVal ProposalID As Long, ByVal HolderName As String, ByVal GivenByName As String, ByVal Area As Double, ByVal RegNo As String, ByVal BIChecked As Byte)
         Dim lsSQL As New System.Text.StringBuilder
-        Dim lbErrorInTrans As Boolean
+        Dim lbTransBegun As Boolean
         Dim lyofReportInTrans As Object
         Try
             'ExtractID, ProposalID
@@ -435,12 +435,12 @@ Public Class NTExtract
                                 .Append(clsFunctions.GetQuote(RegNo, False) & ", ") _
                                 .Append(BIChecked & ")")
 
-            lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
+            lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
             lyofReportInTrans = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_ExtractAttornyDetails", "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
 
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             lyofReportInTrans = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "CreateNTExtractAttornyDetails", lexErr.Message)
         End Try
@@ -471,7 +471,7 @@ Public Class NTExtract
     End Function
     Public Function UpdateNTExtractAttornyDetails(ByVal ProposalID As Long, ByVal HolderName As String, ByVal GivenByName As String, ByVal Area As Double, ByVal RegNo As String, ByVal BIChecked As Byte)
         Dim lsSQL As New System.Text.StringBuilder
-        Dim lbErrorInTrans As Boolean
+        Dim lbTransBegun As Boolean
         Dim lyofReportInTrans As Object
 
         Try
@@ -487,11 +487,11 @@ Public Class NTExtract
                     .Append(" AND GivenByName = ").Append(clsFunctions.GetQuote(GivenByName, False))
 
 
-            lbErrorInTrans = clsDataAccessFunctions.BeginTrans("TCDataSource")
+            lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
             clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
         Catch lexErr As Exception
-            clsDataAccessFunctions.RollBackTrans(lbErrorInTrans, "TCDataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "UpdateNTExtractAttornyDetails", lexErr.Message)
         End Try
         Return lyofReportInTrans

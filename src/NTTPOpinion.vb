@@ -105,7 +105,7 @@ Public Class NTTPOpinion
         'Comments   : Add
         'Returns    : New Key created for NT_TPOpinion
         Dim lobjSB As New System.Text.StringBuilder
-        Dim llngTransCount As Boolean
+        Dim lbTransBegun As Boolean
 
         Try
             lobjSB.Append("INSERT INTO NT_TPOpinion").Append("(ProposalID, OutwardNo,").Append("TPOpinionDate, FinalPlotNo,").Append("OwnerName, IsBetterMentChg,").Append("TPODetails, TPORemarks) ")
@@ -118,13 +118,13 @@ Public Class NTTPOpinion
             lobjSB.Append(GetQuote(msTPODetails, False) & ", ")
             lobjSB.Append(GetQuote(msTPORemarks, False) & ")")
 
-            llngTransCount = BeginTrans("TCDataSource")
+            lbTransBegun = BeginTrans("TCDataSource")
             mlTPOpinionID = AddData(lobjSB.ToString, "NT_TPOpinion", "TCDataSource")
             CreateNTTPOpinion = mlTPOpinionID
-            CommitTrans(llngTransCount, "TCDataSource")
+            CommitTrans(lbTransBegun, "TCDataSource")
 
         Catch ex As Exception
-            RollBackTrans(llngTransCount, "TCDataSource")
+            RollBackTrans(lbTransBegun, "TCDataSource")
             CreateNTTPOpinion = 0
             mlTPOpinionID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTPOpinion", "CreateNTTPOpinion", ex.Message)
@@ -175,7 +175,7 @@ Public Class NTTPOpinion
     End Sub
     Private Function UpdateNTTPOpinion()
         Dim lobjSB As New System.Text.StringBuilder
-        Dim llngTransCount As Boolean
+        Dim lbTransBegun As Boolean
         Try
             lobjSB.Append("UPDATE NT_TPOpinion ").Append("SET ProposalID = ").Append(mlProposalID & ", ")
             lobjSB.Append("OutwardNo = ").Append(GetQuote(msOutwardNo, False) & ", ")
@@ -186,11 +186,11 @@ Public Class NTTPOpinion
             lobjSB.Append("TPODetails = ").Append(GetQuote(msTPODetails, False) & ", ")
             lobjSB.Append("TPORemarks = ").Append(GetQuote(msTPORemarks, False))
             lobjSB.Append(" WHERE TPOpinionID = ").Append(mlTPOpinionID)
-            llngTransCount = BeginTrans("TCDataSource")
+            lbTransBegun = BeginTrans("TCDataSource")
             UpdateNTTPOpinion = UpdateData(lobjSB.ToString, "TCDataSource")
-            CommitTrans(llngTransCount, "TCDataSource")
+            CommitTrans(lbTransBegun, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(llngTransCount, "TCDataSource")
+            RollBackTrans(lbTransBegun, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTPOpinion", "UpdateNTTPOpinion", ex.Message)
         End Try
     End Function

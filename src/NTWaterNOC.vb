@@ -61,7 +61,7 @@ Public Class NTWaterNOC
         'Comments   : Add WaterNOC
         'Returns    : New Key created for NT_WaterNOC
         Dim lobjSB As New System.Text.StringBuilder
-        Dim llngTransCount As Boolean
+        Dim lbTransBegun As Boolean
 
         Try
             lobjSB.Append("INSERT INTO NT_WaterNOC").Append("(ProposalID, OutwardNo,").Append("WaterNOCDate, WaterNOCRemarks) ")
@@ -70,13 +70,13 @@ Public Class NTWaterNOC
             lobjSB.Append(GetQuote(mdWaterNOCDate, False) & ", ")
             lobjSB.Append(GetQuote(msWaterNOCRemarks, False) & ")")
 
-            llngTransCount = BeginTrans("TCDataSource")
+            lbTransBegun = BeginTrans("TCDataSource")
             mlWaterNOCID = AddData(lobjSB.ToString, "NT_WaterNOC", "TCDataSource")
             CreateNTWaterNOC = mlWaterNOCID
-            CommitTrans(llngTransCount, "TCDataSource")
+            CommitTrans(lbTransBegun, "TCDataSource")
 
         Catch ex As Exception
-            RollBackTrans(llngTransCount, "TCDataSource")
+            RollBackTrans(lbTransBegun, "TCDataSource")
             CreateNTWaterNOC = 0
             mlWaterNOCID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTWaterNOC", "CreateNTWaterNOC", ex.Message)
@@ -122,7 +122,7 @@ Public Class NTWaterNOC
     Private Function UpdateNTWaterNOC()
         'Comments   : Update NT Water NOC
         Dim lobjSB As New System.Text.StringBuilder
-        Dim llngTransCount As Boolean
+        Dim lbTransBegun As Boolean
 
         Try
             lobjSB.Append("UPDATE NT_WaterNOC ").Append("SET ProposalID = ").Append(mlProposalID & ", ")
@@ -131,12 +131,12 @@ Public Class NTWaterNOC
             lobjSB.Append("WaterNOCRemarks = ").Append(GetQuote(msWaterNOCRemarks, False))
             lobjSB.Append(" WHERE WaterNOCID = ").Append(mlWaterNOCID)
 
-            llngTransCount = BeginTrans("TCDataSource")
+            lbTransBegun = BeginTrans("TCDataSource")
             UpdateNTWaterNOC = UpdateData(lobjSB.ToString, "TCDataSource")
-            CommitTrans(llngTransCount, "TCDataSource")
+            CommitTrans(lbTransBegun, "TCDataSource")
 
         Catch ex As Exception
-            RollBackTrans(llngTransCount, "TCDataSource")
+            RollBackTrans(lbTransBegun, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTWaterNOC", "UpdateNTWaterNOC", ex.Message)
         End Try
     End Function

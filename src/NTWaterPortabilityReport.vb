@@ -81,7 +81,7 @@ Public Class NTWaterPortabilityReport
         'Comments   : Add WaterPortabilityReport
         'Returns    : New Key created for NT_WaterPortabilityReport
         Dim lobjSB As New System.Text.StringBuilder
-        Dim llngTransCount As Boolean
+        Dim lbTransBegun As Boolean
 
         Try
             lobjSB.Append("INSERT INTO NT_WaterPortabilityReport").Append("(ProposalID, LabName,").Append("ReportDate, IsPortable,").Append("SpecialCondition, ReportRemarks) ")
@@ -92,13 +92,13 @@ Public Class NTWaterPortabilityReport
             lobjSB.Append(GetQuote(msSpecialCondition, False) & ", ")
             lobjSB.Append(GetQuote(msReportRemarks, False) & ")")
 
-            llngTransCount = BeginTrans("TCDataSource")
+            lbTransBegun = BeginTrans("TCDataSource")
             mlReportID = AddData(lobjSB.ToString, "NT_WaterPortabilityReport", "TCDataSource")
             CreateNTWaterPortabilityReport = mlReportID
-            CommitTrans(llngTransCount, "TCDataSource")
+            CommitTrans(lbTransBegun, "TCDataSource")
 
         Catch ex As Exception
-            RollBackTrans(llngTransCount, "TCDataSource")
+            RollBackTrans(lbTransBegun, "TCDataSource")
             CreateNTWaterPortabilityReport = 0
             mlReportID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTStructuralWaterPortabilityReport", "CreateNTWaterPortabilityReport", ex.Message)
@@ -146,7 +146,7 @@ Public Class NTWaterPortabilityReport
     Private Function UpdateNTWaterPortabilityReport()
         'Comments   : Update 
         Dim lobjSB As New System.Text.StringBuilder
-        Dim llngTransCount As Boolean
+        Dim lbTransBegun As Boolean
 
         Try
             lobjSB.Append("UPDATE NT_WaterPortabilityReport ").Append("SET ProposalID = ").Append(mlProposalID & ", ")
@@ -157,12 +157,12 @@ Public Class NTWaterPortabilityReport
             lobjSB.Append("ReportRemarks = ").Append(GetQuote(msReportRemarks, False))
             lobjSB.Append(" WHERE ReportID = " & mlReportID)
 
-            llngTransCount = BeginTrans("TCDataSource")
+            lbTransBegun = BeginTrans("TCDataSource")
             UpdateNTWaterPortabilityReport = UpdateData(lobjSB.ToString, "TCDataSource")
-            CommitTrans(llngTransCount, "TCDataSource")
+            CommitTrans(lbTransBegun, "TCDataSource")
 
         Catch ex As Exception
-            RollBackTrans(llngTransCount, "TCDataSource")
+            RollBackTrans(lbTransBegun, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTWaterPortabilityReport", "UpdateNTWaterPortabilityReport", ex.Message)
         End Try
     End Function

@@ -89,7 +89,7 @@ Public Class NTWaterYieldReport
     ''' </summary>
     Private Function CreateNTWaterYieldReport()
         Dim lstrSQL As New StringBuilder
-        Dim llngTransactionID As Boolean
+        Dim lbTransBegun As Boolean
         Try
             lstrSQL.Append("INSERT INTO NT_WaterYieldReport").Append("(ProposalID, CompanyName,")
             lstrSQL.Append("YieldDate, YieldQuantity,").Append("YieldMethod, YieldRemarks) ")
@@ -99,14 +99,14 @@ Public Class NTWaterYieldReport
             lstrSQL.Append(mdYieldQuantity & ", ")
             lstrSQL.Append(GetQuote(msYieldMethod, False) & ", ")
             lstrSQL.Append(GetQuote(msYieldRemarks, False) & ")")
-            llngTransactionID = BeginTrans("TCDataSource")
+            lbTransBegun = BeginTrans("TCDataSource")
             ' The value AddData returns is stored as this report's key and is also the function's
             ' result.
             mlReportID = AddData(lstrSQL.ToString, "NT_WaterYieldReport", "TCDataSource")
             CreateNTWaterYieldReport = mlReportID
-            CommitTrans(llngTransactionID, "TCDataSource")
+            CommitTrans(lbTransBegun, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(llngTransactionID, "TCDataSource")
+            RollBackTrans(lbTransBegun, "TCDataSource")
             CreateNTWaterYieldReport = 0
             mlReportID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", _
@@ -173,7 +173,7 @@ Public Class NTWaterYieldReport
     ''' </summary>
     Private Function UpdateNTWaterYieldReport()
         Dim lstrSQL As New StringBuilder
-        Dim llngTransactionID As Boolean
+        Dim lbTransBegun As Boolean
         Dim llngRowsAffected As Int64
         Try
             lstrSQL.Append("UPDATE NT_WaterYieldReport ")
@@ -184,12 +184,12 @@ Public Class NTWaterYieldReport
             lstrSQL.Append("YieldMethod = ").Append(GetQuote(msYieldMethod, False) & ", ")
             lstrSQL.Append("YieldRemarks = ").Append(GetQuote(msYieldRemarks, False))
             lstrSQL.Append(" WHERE YieldReportID = ").Append(mlReportID)
-            llngTransactionID = BeginTrans("TCDataSource")
+            lbTransBegun = BeginTrans("TCDataSource")
             llngRowsAffected = UpdateData(lstrSQL.ToString, "TCDataSource")
             UpdateNTWaterYieldReport = llngRowsAffected
-            CommitTrans(llngTransactionID, "TCDataSource")
+            CommitTrans(lbTransBegun, "TCDataSource")
         Catch ex As Exception
-            RollBackTrans(llngTransactionID, "TCDataSource")
+            RollBackTrans(lbTransBegun, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", _
                         "NTWaterYieldReport", "UpdateNTWaterYieldReport", ex.Message)
         End Try

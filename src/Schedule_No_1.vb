@@ -64,15 +64,15 @@ Public Class NTPlotAmalgamation
 
     Private Function CreateNTPlotAmalgamation()
         Dim lsSQL As New Text.StringBuilder
-        Dim llTransID As Boolean
+        Dim lbTransBegun As Boolean
         Try
             lsSQL.Append("INSERT INTO NT_PlotAmalgamation").Append("(ProposalID, OutwardNo,").Append("PlotArea, PlotAmalgamationDate,").Append("PlotAmalgamationRemarks) ").Append("VALUES (").Append(mlProposalID & ", ").Append(clsFunctions.GetQuote(msOutwardNo) & ", ").Append(mdPlotArea & ", ").Append(clsFunctions.GetQuote(mdPlotAmalgamationDate) & ", ").Append(clsFunctions.GetQuote(msPlotAmalgamationRemarks) & ")")
-            llTransID = clsDataAccessFunctions.BeginTrans("TCDataSource")
+            lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
             mlPlotAmalgamationID = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_PlotAmalgamation", "TCDataSource")
             CreateNTPlotAmalgamation = mlPlotAmalgamationID
-            clsDataAccessFunctions.CommitTrans(llTransID, "TCDataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
         Catch ex As Exception
-            clsDataAccessFunctions.RollBackTrans(llTransID, "TCDataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             CreateNTPlotAmalgamation = 0
             mlPlotAmalgamationID = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTPlotAmalgamation", "CreateNTPlotAmalgamation", ex.Message)
@@ -110,14 +110,14 @@ Public Class NTPlotAmalgamation
 
     Private Function UpdateNTPlotAmalgamation()
         Dim lsSQL As New Text.StringBuilder
-        Dim llTransID As Boolean
+        Dim lbTransBegun As Boolean
         Try
             lsSQL.Append("UPDATE NT_PlotAmalgamation ").Append("SET ProposalID = ").Append(mlProposalID & ", ").Append("OutwardNo = ").Append(clsFunctions.GetQuote(msOutwardNo) & ", ").Append("PlotArea = ").Append(mdPlotArea & ", ").Append("PlotAmalgamationDate = ").Append(clsFunctions.GetQuote(mdPlotAmalgamationDate) & ", ").Append("PlotAmalgamationRemarks = ").Append(clsFunctions.GetQuote(msPlotAmalgamationRemarks)).Append(" WHERE PlotAmalgamationID  = ").Append(mlPlotAmalgamationID)
-            llTransID = clsDataAccessFunctions.BeginTrans("TCDataSource")
+            lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
             UpdateNTPlotAmalgamation = clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(llTransID, "TCDataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
         Catch ex As Exception
-            clsDataAccessFunctions.RollBackTrans(llTransID, "TCDataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTPlotAmalgamation", "UpdateNTPlotAmalgamation", ex.Message)
         End Try
     End Function
@@ -196,15 +196,15 @@ Public Class NTPlotSubdivision
 
     Private Function CreateNTPlotSubdivision()
         Dim lsSQL As New Text.StringBuilder
-        Dim llTransID As Boolean
+        Dim lbTransBegun As Boolean
         Try
             lsSQL.Append("INSERT INTO NT_PlotSubdivision").Append("(ProposalID, OutwardNo,").Append("PlotArea, PlotSubdivisionDate,").Append("PlotSubdivisionRemarks) ").Append("VALUES (").Append(mlProposalID & ", ").Append(clsFunctions.GetQuote(msOutwardNo) & ", ").Append(mdPlotArea & ", ").Append(clsFunctions.GetQuote(mdPlotSubdivisionDate) & ", ").Append(clsFunctions.GetQuote(msPlotSubdivisionRemarks) & ")")
-            llTransID = clsDataAccessFunctions.BeginTrans("TCDataSource")
+            lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
             mlPlotSubdivisionID = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_PlotSubdivision", "TCDataSource")
             CreateNTPlotSubdivision = mlPlotSubdivisionID
-            clsDataAccessFunctions.CommitTrans(llTransID, "TCDataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
         Catch ex As Exception
-            clsDataAccessFunctions.RollBackTrans(llTransID, "TCDataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             CreateNTPlotSubdivision = 0
             mlPlotSubdivisionID = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTPlotSubdivision", "CreateNTPlotSubdivision", ex.Message)
@@ -242,14 +242,14 @@ Public Class NTPlotSubdivision
 
     Private Function UpdateNTPlotSubdivision()
         Dim lsSQL As New Text.StringBuilder
-        Dim llTransID As Boolean
+        Dim lbTransBegun As Boolean
         Try
             lsSQL.Append("UPDATE NT_PlotSubdivision ").Append("SET ProposalID = ").Append(mlProposalID & ", ").Append("OutwardNo = ").Append(clsFunctions.GetQuote(msOutwardNo) & ", ").Append("PlotArea = ").Append(mdPlotArea & ", ").Append("PlotSubdivisionDate = ").Append(clsFunctions.GetQuote(mdPlotSubdivisionDate) & ", ").Append("PlotSubdivisionRemarks = ").Append(clsFunctions.GetQuote(msPlotSubdivisionRemarks)).Append(" WHERE PlotSubdivisionID  = ").Append(mlPlotSubdivisionID)
-            llTransID = clsDataAccessFunctions.BeginTrans("TCDataSource")
+            lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
             UpdateNTPlotSubdivision = clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
-            clsDataAccessFunctions.CommitTrans(llTransID, "TCDataSource")
+            clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
         Catch ex As Exception
-            clsDataAccessFunctions.RollBackTrans(llTransID, "TCDataSource")
+            clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTPlotSubdivision", "UpdateNTPlotSubdivision", ex.Message)
         End Try
     End Function
