@@ -49,7 +49,7 @@ Public Class NTExtract
     Private Function CreateNTExtractHead()
         Dim lsSQL As New System.Text.StringBuilder
         Dim lbTransBegun As Boolean
-        Dim lyofReportInTrans As Object
+        Dim lyResult As Object
         Try
             'ExtractID, ProposalID, UtaraCount, ExtractRemarks
             lsSQL.Append("INSERT INTO NT_ExtractHead") _
@@ -60,17 +60,17 @@ Public Class NTExtract
 
             lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
             mlExtractID = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_ExtractHead", "TCDataSource")
-            lyofReportInTrans = mlExtractID
+            lyResult = mlExtractID
             clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
 
         Catch lexErr As Exception
             clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
-            lyofReportInTrans = 0
+            lyResult = 0
             mlExtractID = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "CreateNTExtractHead", lexErr.Message)
         End Try
 
-        Return lyofReportInTrans
+        Return lyResult
     End Function
 
     Public Function GetNTExtractHeadByID(ByVal plProposalID As Long, Optional ByVal plExtractID As Long = 0)
@@ -114,7 +114,7 @@ Public Class NTExtract
     Private Function UpdateNTExtractHead()
         Dim lsSQL As New System.Text.StringBuilder
         Dim lbTransBegun As Boolean
-        Dim lyofReportInTrans As Object
+        Dim lyResult As Object
 
         Try
             lsSQL.Append("UPDATE NT_ExtractHead ") _
@@ -124,13 +124,13 @@ Public Class NTExtract
                     .Append(" WHERE ExtractID = " & mlExtractID)
 
             lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
-            lyofReportInTrans = clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
+            lyResult = clsDataAccessFunctions.UpdateData(lsSQL.ToString, "TCDataSource")
             clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
         Catch lexErr As Exception
             clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "UpdateNTExtractHead", lexErr.Message)
         End Try
-        Return lyofReportInTrans
+        Return lyResult
     End Function
 
     Public Function Save()
@@ -144,7 +144,7 @@ Public Class NTExtract
     Public Function CreateNTExtractDetails(ByVal ProposalID As Long, ByVal UtaraNo As Integer, ByVal SurveyNo As String, ByVal HissaNo As String, ByVal UtaraDate As Date, ByVal PossesionCategory As String, ByVal OwnerCount As Integer, ByVal UtaraArea As Double, ByVal AreaDivision As String, ByVal PAHCount As Integer, ByVal PAHGroupCount As Integer, ByVal BIChecked As Byte)
         Dim lsSQL As New System.Text.StringBuilder
         Dim lbTransBegun As Boolean
-        Dim lyofReportInTrans As Object
+        Dim lyResult As Object
         Try
             'ExtractID, ProposalID
             'UtaraNo, SurveyNo
@@ -176,16 +176,16 @@ Public Class NTExtract
                                 .Append(BIChecked & ")")
 
             lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
-            lyofReportInTrans = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_ExtractDetails", "TCDataSource")
+            lyResult = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_ExtractDetails", "TCDataSource")
             clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
 
         Catch lexErr As Exception
             clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
-            lyofReportInTrans = 0
+            lyResult = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "CreateNTExtractDetails", lexErr.Message)
         End Try
 
-        Return lyofReportInTrans
+        Return lyResult
     End Function
 
     Public Function GetNTExtractDetailsByID(ByVal plExtractID As Long, Optional ByVal plProposalID As Long = 0) As DataTable
@@ -217,7 +217,7 @@ Public Class NTExtract
     Public Function UpdateNTExtractDetails(ByVal ProposalID As Long, ByVal UtaraNo As Integer, ByVal SurveyNo As String, ByVal HissaNo As String, ByVal UtaraDate As Date, ByVal PossesionCategory As String, ByVal OwnerCount As Integer, ByVal UtaraArea As Double, ByVal AreaDivision As String, ByVal PAHCount As Integer, ByVal PAHGroupCount As Integer, ByVal BIChecked As Byte)
         Dim lsSQL As New System.Text.StringBuilder
         Dim lbTransBegun As Boolean
-        Dim lyofReportInTrans As Object
+        Dim lyResult As Object
 
         Try
             lsSQL.Append("UPDATE NT_ExtractDetails ") _
@@ -242,12 +242,12 @@ Public Class NTExtract
             clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "UpdateNTExtractDetails", lexErr.Message)
         End Try
-        Return lyofReportInTrans
+        Return lyResult
     End Function
     Public Function CreateNTExtractOwnershipDetails(ByVal ProposalID As Long, ByVal OwnerName As String, ByVal IsProposer As Byte, ByVal IndivisualArea As Double, ByVal OwnerGroupNo As String, ByVal OwnerGroupStatus As String, ByVal Encumbrances As String, ByVal BIChecked As Byte)
         Dim lsSQL As New System.Text.StringBuilder
         Dim lbTransBegun As Boolean
-        Dim lyofReportInTrans As Object
+        Dim lyResult As Object
         Try
             'ExtractID, ProposalID
             'OwnerName, IsProposer
@@ -271,16 +271,16 @@ Public Class NTExtract
                                 .Append(BIChecked & ")")
 
             lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
-            lyofReportInTrans = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_ExtractOwnershipDetails", "TCDataSource")
+            lyResult = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_ExtractOwnershipDetails", "TCDataSource")
             clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
 
         Catch lexErr As Exception
             clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
-            lyofReportInTrans = 0
+            lyResult = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "CreateNTExtractOwnershipDetails", lexErr.Message)
         End Try
 
-        Return lyofReportInTrans
+        Return lyResult
     End Function
     Public Function GetNTExtractOwnershipDetailsByID(ByVal plExtractID As Long, Optional ByVal plProposalID As Long = 0) As DataTable
         Dim lSQLStr As New System.Text.StringBuilder
@@ -309,7 +309,7 @@ Public Class NTExtract
     Public Function UpdateNTExtractOwnershipDetails(ByVal ProposalID As Long, ByVal OwnerName As String, ByVal IsProposer As Byte, ByVal IndivisualArea As Double, ByVal OwnerGroupNo As String, ByVal OwnerGroupStatus As String, ByVal Encumbrances As String, ByVal BIChecked As Byte)
         Dim lsSQL As New System.Text.StringBuilder
         Dim lbTransBegun As Boolean
-        Dim lyofReportInTrans As Object
+        Dim lyResult As Object
 
         Try
             lsSQL.Append("UPDATE NT_ExtractOwnershipDetails ") _
@@ -332,12 +332,12 @@ Public Class NTExtract
             clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "UpdateNTExtractOwnershipDetails", lexErr.Message)
         End Try
-        Return lyofReportInTrans
+        Return lyResult
     End Function
     Public Function CreateNTExtractAttornyGroupDetails(ByVal ProposalID As Long, ByVal HolderName As String, ByVal GroupNo As String, ByVal PAHSigned As Byte, ByVal BIChecked As Byte)
         Dim lsSQL As New System.Text.StringBuilder
         Dim lbTransBegun As Boolean
-        Dim lyofReportInTrans As Object
+        Dim lyResult As Object
         Try
             'ExtractID, ProposalID
             'HolderName, GroupNo
@@ -355,16 +355,16 @@ Public Class NTExtract
                                 .Append(BIChecked & ")")
 
             lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
-            lyofReportInTrans = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_ExtractAttornyGroupDetails", "TCDataSource")
+            lyResult = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_ExtractAttornyGroupDetails", "TCDataSource")
             clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
 
         Catch lexErr As Exception
             clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
-            lyofReportInTrans = 0
+            lyResult = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "CreateNTExtractAttornyGroupDetails", lexErr.Message)
         End Try
 
-        Return lyofReportInTrans
+        Return lyResult
     End Function
     Public Function GetNTExtractAttornyGroupDetailsByID(ByVal plExtractID As Long, Optional ByVal plProposalID As Long = 0) As DataTable
         Dim lSQLStr As New System.Text.StringBuilder
@@ -392,7 +392,7 @@ Public Class NTExtract
     Public Function UpdateNTExtractAttornyGroupDetails(ByVal ProposalID As Long, ByVal HolderName As String, ByVal GroupNo As String, ByVal PAHSigned As Byte, ByVal BIChecked As Byte)
         Dim lsSQL As New System.Text.StringBuilder
         Dim lbTransBegun As Boolean
-        Dim lyofReportInTrans As Object
+        Dim lyResult As Object
 
         Try
             lsSQL.Append("UPDATE NT_ExtractAttornyGroupDetails ") _
@@ -411,12 +411,12 @@ Public Class NTExtract
             clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "UpdateNTExtractAttornyGroupDetails", lexErr.Message)
         End Try
-        Return lyofReportInTrans
+        Return lyResult
     End Function
     Public Function CreateNTExtractAttornyDetails(ByVal ProposalID As Long, ByVal HolderName As String, ByVal GivenByName As String, ByVal Area As Double, ByVal RegNo As String, ByVal BIChecked As Byte)
         Dim lsSQL As New System.Text.StringBuilder
         Dim lbTransBegun As Boolean
-        Dim lyofReportInTrans As Object
+        Dim lyResult As Object
         Try
             'ExtractID, ProposalID
             'HolderName,GivenByName
@@ -436,16 +436,16 @@ Public Class NTExtract
                                 .Append(BIChecked & ")")
 
             lbTransBegun = clsDataAccessFunctions.BeginTrans("TCDataSource")
-            lyofReportInTrans = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_ExtractAttornyDetails", "TCDataSource")
+            lyResult = clsDataAccessFunctions.AddData(lsSQL.ToString, "NT_ExtractAttornyDetails", "TCDataSource")
             clsDataAccessFunctions.CommitTrans(lbTransBegun, "TCDataSource")
 
         Catch lexErr As Exception
             clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
-            lyofReportInTrans = 0
+            lyResult = 0
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "CreateNTExtractAttornyDetails", lexErr.Message)
         End Try
 
-        Return lyofReportInTrans
+        Return lyResult
     End Function
     Public Function GetNTExtractAttornyDetailsByID(ByVal plExtractID As Long, Optional ByVal plProposalID As Long = 0) As DataTable
         Dim lSQLStr As New System.Text.StringBuilder
@@ -472,7 +472,7 @@ Public Class NTExtract
     Public Function UpdateNTExtractAttornyDetails(ByVal ProposalID As Long, ByVal HolderName As String, ByVal GivenByName As String, ByVal Area As Double, ByVal RegNo As String, ByVal BIChecked As Byte)
         Dim lsSQL As New System.Text.StringBuilder
         Dim lbTransBegun As Boolean
-        Dim lyofReportInTrans As Object
+        Dim lyResult As Object
 
         Try
             lsSQL.Append("UPDATE NT_ExtractAttornyDetails ") _
@@ -494,7 +494,7 @@ Public Class NTExtract
             clsDataAccessFunctions.RollBackTrans(lbTransBegun, "TCDataSource")
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTExtract", "UpdateNTExtractAttornyDetails", lexErr.Message)
         End Try
-        Return lyofReportInTrans
+        Return lyResult
     End Function
 
 
