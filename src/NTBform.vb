@@ -224,19 +224,19 @@ Public Class NTBform
     ''' differs only by case, so "BFormID" finds it. Any DBNull column makes CType throw, and the
     ''' caller's Catch handles it.
     ''' </summary>
-    Private Sub Initialise_NTBform(ByRef pyNTBform As NTBform, ByVal pdtDesignation As DataRow)
+    Private Sub Initialise_NTBform(ByRef pyNTBform As NTBform, ByVal pdtNTBform As DataRow)
         With pyNTBform
-            .ProposalID = CType(pdtDesignation("ProposalID"), Long)
-            .BFormID = CType(pdtDesignation("BFormID"), Long)
-            .OutWordNo = CType(pdtDesignation("OutWordNo"), String)
-            .BFormDate = CType(pdtDesignation("BFormDate"), Date)
-            .FinalPlotNo = CType(pdtDesignation("FinalPlotNo"), String)
-            .FinalPlotArea = CType(pdtDesignation("FinalPlotArea"), Double)
-            .TownPlanScheme = CType(pdtDesignation("TownPlanScheme"), String)
-            .IsBetterMentReq = CType(pdtDesignation("IsBetterMentReq"), Integer)
-            .ChallanNo = CType(pdtDesignation("ChallanNo"), String)
-            .ChallanDate = CType(pdtDesignation("ChallanDate"), Date)
-            .BFormRemaks = CType(pdtDesignation("BFormRemaks"), String)
+            .ProposalID = CType(pdtNTBform("ProposalID"), Long)
+            .BFormID = CType(pdtNTBform("BFormID"), Long)
+            .OutWordNo = CType(pdtNTBform("OutWordNo"), String)
+            .BFormDate = CType(pdtNTBform("BFormDate"), Date)
+            .FinalPlotNo = CType(pdtNTBform("FinalPlotNo"), String)
+            .FinalPlotArea = CType(pdtNTBform("FinalPlotArea"), Double)
+            .TownPlanScheme = CType(pdtNTBform("TownPlanScheme"), String)
+            .IsBetterMentReq = CType(pdtNTBform("IsBetterMentReq"), Integer)
+            .ChallanNo = CType(pdtNTBform("ChallanNo"), String)
+            .ChallanDate = CType(pdtNTBform("ChallanDate"), Date)
+            .BFormRemaks = CType(pdtNTBform("BFormRemaks"), String)
         End With
     End Sub
 

@@ -371,10 +371,10 @@ Public Class NTDPOpinion
             If plDPOpinoinID <> 0 Then lstrSQL.Append(" AND DPOpinoinID = ").Append(plDPOpinoinID)
 
             With GetData(lstrSQL.ToString, "", Nothing, "TCDataSource").Tables(0)
-                Dim larrNTDPOpinion As New NTDPOpinion
-                larrNTDPOpinion.ProposalID = plProposalID
-                If .Rows.Count <> 0 Then Initialise_NTDPOpinion(larrNTDPOpinion, .Rows(0))
-                Return larrNTDPOpinion
+                Dim lyNTDPOpinion As New NTDPOpinion
+                lyNTDPOpinion.ProposalID = plProposalID
+                If .Rows.Count <> 0 Then Initialise_NTDPOpinion(lyNTDPOpinion, .Rows(0))
+                Return lyNTDPOpinion
             End With
 
         Catch ex As Exception

@@ -107,14 +107,14 @@ Public Class NTDevelopmentAgreement
             End If
             Dim dtTable As DataTable
             dtTable = clsDataAccessFunctions.GetData(lsSQL.ToString, "", Nothing, "TCDataSource").Tables(0)
-            Dim NTDevelopmentAgreement As NTDevelopmentAgreement = New NTDevelopmentAgreement
-            NTDevelopmentAgreement.ProposalID = plProposalID
+            Dim lyNTDevelopmentAgreement As NTDevelopmentAgreement = New NTDevelopmentAgreement
+            lyNTDevelopmentAgreement.ProposalID = plProposalID
             If dtTable.Rows.Count = 0 Then
-                Return NTDevelopmentAgreement
+                Return lyNTDevelopmentAgreement
             Else
-                NTDevelopmentAgreement = New NTDevelopmentAgreement
-                Initialise_NTDevelopmentAgreement(NTDevelopmentAgreement, dtTable.Rows(0))
-                Return NTDevelopmentAgreement
+                lyNTDevelopmentAgreement = New NTDevelopmentAgreement
+                Initialise_NTDevelopmentAgreement(lyNTDevelopmentAgreement, dtTable.Rows(0))
+                Return lyNTDevelopmentAgreement
             End If
 
         Catch ex As Exception

@@ -83,12 +83,12 @@ Public Class NTDevelopmentLayout
                 lsSQL.Append(" AND DevLayoutID = ").Append(plDevLayoutID)
             End If
             Dim dtTable As DataTable = clsDataAccessFunctions.GetData(lsSQL.ToString, "", Nothing, "TCDataSource").Tables(0)
-            Dim NTDevLayout As NTDevelopmentLayout = New NTDevelopmentLayout
-            NTDevLayout.ProposalID = plProposalID
+            Dim lyNTDevLayout As NTDevelopmentLayout = New NTDevelopmentLayout
+            lyNTDevLayout.ProposalID = plProposalID
             If dtTable.Rows.Count <> 0 Then
-                Initialise_NTDevLayout(NTDevLayout, dtTable.Rows(0))
+                Initialise_NTDevLayout(lyNTDevLayout, dtTable.Rows(0))
             End If
-            GetNTDevLayoutByID = NTDevLayout
+            GetNTDevLayoutByID = lyNTDevLayout
         Catch ex As Exception
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTDevLayout", "GetNTDevLayoutByID", ex.Message)
         End Try

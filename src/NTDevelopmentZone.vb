@@ -51,7 +51,7 @@ Public Class NTDevelopmentZone
     End Function
     Public Function GetNTDevelopmentZoneHeadByID(ByVal plProposalID As Long, Optional ByVal plZoneMapID As Long = 0)
         Dim lsSQL As New StringBuilder
-        Dim NTDevelopmentZone As NTDevelopmentZone
+        Dim lyNTDevelopmentZone As NTDevelopmentZone
         Try
             lsSQL.Append("SELECT ZoneMapID, ProposalID, ZoneMapRemarks ").Append( _
             "FROM NT_DevelopmentZoneHead ").Append( _
@@ -60,12 +60,12 @@ Public Class NTDevelopmentZone
                 lsSQL.Append(" AND ZoneMapID = ").Append(plZoneMapID)
             End If
             Dim dtTable As DataTable = clsDataAccessFunctions.GetData(lsSQL.ToString, "", Nothing, "TCDataSource").Tables(0)
-            NTDevelopmentZone = New NTDevelopmentZone
-            NTDevelopmentZone.ProposalID = plProposalID
+            lyNTDevelopmentZone = New NTDevelopmentZone
+            lyNTDevelopmentZone.ProposalID = plProposalID
             If dtTable.Rows.Count <> 0 Then
-                Initialise_NTDevelopmentZoneHead(NTDevelopmentZone, dtTable.Rows(0))
+                Initialise_NTDevelopmentZoneHead(lyNTDevelopmentZone, dtTable.Rows(0))
             End If
-            GetNTDevelopmentZoneHeadByID = NTDevelopmentZone
+            GetNTDevelopmentZoneHeadByID = lyNTDevelopmentZone
         Catch ex As Exception
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTDevelopmentZone", "GetNTDevelopmentZoneHeadByID", ex.Message)
         End Try

@@ -114,10 +114,10 @@ Public Class NTDrainageNOC
             If plDrainageNOCID <> 0 Then lstrSQL.Append(" AND DrainageNOCID = ").Append(plDrainageNOCID)
 
             With GetData(lstrSQL.ToString, "", Nothing, "TCDataSource").Tables(0)
-                Dim larrNTDrainageNOC As New NTDrainageNOC
-                larrNTDrainageNOC.ProposalID = plProposalID
-                If .Rows.Count <> 0 Then Initialise_NTDrainageNOC(larrNTDrainageNOC, .Rows(0))
-                GetNTDrainageNOCByID = larrNTDrainageNOC
+                Dim lyNTDrainageNOC As New NTDrainageNOC
+                lyNTDrainageNOC.ProposalID = plProposalID
+                If .Rows.Count <> 0 Then Initialise_NTDrainageNOC(lyNTDrainageNOC, .Rows(0))
+                GetNTDrainageNOCByID = lyNTDrainageNOC
             End With
 
 

@@ -85,13 +85,13 @@ Public Class NTMAHADALeaseDeed
                 lsSQL.Append(" AND MahadaID = ").Append(plMahadaID)
             End If
 
-            Dim ldtbLicense As DataTable = GetData(lsSQL.ToString, "", Nothing, "TCDataSource").Tables(0)
-            Dim lobjLicense As New NTMAHADALeaseDeed
-            lobjLicense.ProposalID = plProposalID
-            If ldtbLicense.Rows.Count <> 0 Then
-                Initialise_NTMAHADALeaseDeed(lobjLicense, ldtbLicense.Rows(0))
+            Dim ldtbLeaseDeed As DataTable = GetData(lsSQL.ToString, "", Nothing, "TCDataSource").Tables(0)
+            Dim lobjLeaseDeed As New NTMAHADALeaseDeed
+            lobjLeaseDeed.ProposalID = plProposalID
+            If ldtbLeaseDeed.Rows.Count <> 0 Then
+                Initialise_NTMAHADALeaseDeed(lobjLeaseDeed, ldtbLeaseDeed.Rows(0))
             End If
-            Return lobjLicense
+            Return lobjLeaseDeed
         Catch lex As Exception
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NT_MAHADALeaseDeed", "GetNT_MAHADALeaseDeedByID", lex.Message)
         End Try

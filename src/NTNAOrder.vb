@@ -133,13 +133,13 @@ Public Class NTNAOrder
                 lsSQL.Append(" AND NAOrderID = ").Append(plNAOrderID)
             End If
 
-            Dim ldtbLicense As DataTable = GetData(lsSQL.ToString, "", Nothing, "TCDataSource").Tables(0)
-            Dim lobjLicense As New NTNAOrder
-            lobjLicense.ProposalID = plProposalID
-            If ldtbLicense.Rows.Count <> 0 Then
-                Initialise_NTNAOrder(lobjLicense, ldtbLicense.Rows(0))
+            Dim ldtbNAOrder As DataTable = GetData(lsSQL.ToString, "", Nothing, "TCDataSource").Tables(0)
+            Dim lobjNAOrder As New NTNAOrder
+            lobjNAOrder.ProposalID = plProposalID
+            If ldtbNAOrder.Rows.Count <> 0 Then
+                Initialise_NTNAOrder(lobjNAOrder, ldtbNAOrder.Rows(0))
             End If
-            Return lobjLicense
+            Return lobjNAOrder
         Catch lex As Exception
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NT_MAHADALeaseDeed", "GetNT_MAHADALeaseDeedByID", lex.Message)
         End Try

@@ -120,12 +120,12 @@ Public Class NTWaterPortabilityReport
             Dim ldtTable As DataTable
             ldtTable = GetData(lobjSB.ToString, "", Nothing, "TCDataSource").Tables(0)
 
-            Dim pyNTWaterPortabilityReport As New NTWaterPortabilityReport
-            pyNTWaterPortabilityReport.ProposalID = plProposalID
+            Dim lyNTWaterPortabilityReport As New NTWaterPortabilityReport
+            lyNTWaterPortabilityReport.ProposalID = plProposalID
             If ldtTable.Rows.Count <> 0 Then
-                Initialise_NTWaterPortabilityReport(pyNTWaterPortabilityReport, ldtTable.Rows(0))
+                Initialise_NTWaterPortabilityReport(lyNTWaterPortabilityReport, ldtTable.Rows(0))
             End If
-            Return pyNTWaterPortabilityReport
+            Return lyNTWaterPortabilityReport
 
         Catch ex As Exception
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTWaterPortabilityReport", "GetNTWaterPortabilityReportByID", ex.Message)
