@@ -194,9 +194,9 @@ Public Class LORRETORBudgetChallanDetailsNew
                 End If
             End If
 
-            Dim lDataset As DataTable = GetData(lstrSQL, "", Nothing, "DataSource").Tables(0)
-            pvCount = lDataset.Rows.Count()
-            GetBudgetMaster = lDataset
+            Dim ldtData As DataTable = GetData(lstrSQL, "", Nothing, "DataSource").Tables(0)
+            pvCount = ldtData.Rows.Count()
+            GetBudgetMaster = ldtData
         Catch ex As Exception
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "LORRETORBudgetChallanDetailsNew", "GetBudgetMaster", ex.Message)
         Finally
@@ -234,9 +234,9 @@ Public Class LORRETORBudgetChallanDetailsNew
                 End If
             End If
 
-            Dim lDataset As DataTable = GetData(lstrSQL, "", Nothing, "DataSource").Tables(0)
-            pvCount = lDataset.Rows.Count()
-            GetChallanBudget = lDataset
+            Dim ldtData As DataTable = GetData(lstrSQL, "", Nothing, "DataSource").Tables(0)
+            pvCount = ldtData.Rows.Count()
+            GetChallanBudget = ldtData
         Catch ex As Exception
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "LORRETORBudgetChallanDetailsNew", "GetBudgetMaster", ex.Message)
         Finally

@@ -653,7 +653,7 @@ Public Class LORRETORChallanDetails
     Public Function UpdateBudgetChallanDetails()
         Dim lrsData As DataSet
         Dim liCount, liBudgetID, liBudgetCode, liValueID As Integer
-        Dim loUpdate As Long
+        Dim llSlotNo As Long
         Dim lsBudgetHeadType, lsBudgetName As String
         Dim lobjChallanBudgetDetails As New LORRETORBudgetChallanDetails()
         Me.msBudgetHeadType = UCase(Trim(Me.msBudgetHeadType))
@@ -662,7 +662,7 @@ Public Class LORRETORChallanDetails
         liCount = 1
         For liCount = 1 To 14
             ' The slot number is also the ValueID written to the line.
-            loUpdate = liCount
+            llSlotNo = liCount
             Select Case liCount
                 Case 1
                     If Len(Trim(Me.msChargesHead1)) > 0 Then
@@ -675,8 +675,8 @@ Public Class LORRETORChallanDetails
                     With lobjChallanBudgetDetails
                         ' The slot's existing line is fetched by challan and slot number before
                         ' its fields are set.
-                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, loUpdate, Me.mlChallanID)
-                        .ValueID = loUpdate
+                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
+                        .ValueID = llSlotNo
                         .ChallanID = CLng(Me.mlChallanID)
                         .Amount = Me.mdAmount1
                         .BudgetID = CLng(liBudgetCode)
@@ -697,8 +697,8 @@ Public Class LORRETORChallanDetails
                         liBudgetCode = 0
                     End If
                     With lobjChallanBudgetDetails
-                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, loUpdate, Me.mlChallanID)
-                        .ValueID = loUpdate
+                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
+                        .ValueID = llSlotNo
                         .ChallanID = CLng(Me.mlChallanID)
                         .Amount = Me.mdAmount2
                         .BudgetID = CLng(liBudgetCode)
@@ -717,8 +717,8 @@ Public Class LORRETORChallanDetails
                         liBudgetCode = 0
                     End If
                     With lobjChallanBudgetDetails
-                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, loUpdate, Me.mlChallanID)
-                        .ValueID = loUpdate
+                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
+                        .ValueID = llSlotNo
                         .ChallanID = CLng(Me.mlChallanID)
                         .Amount = Me.mdAmount3
                         .BudgetID = CLng(liBudgetCode)
@@ -737,8 +737,8 @@ Public Class LORRETORChallanDetails
                         liBudgetCode = 0
                     End If
                     With lobjChallanBudgetDetails
-                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, loUpdate, Me.mlChallanID)
-                        .ValueID = loUpdate
+                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
+                        .ValueID = llSlotNo
                         .ChallanID = CLng(Me.mlChallanID)
                         .Amount = Me.mdAmount4
                         .BudgetID = CLng(liBudgetCode)
@@ -750,8 +750,8 @@ Public Class LORRETORChallanDetails
                     End With
                 Case 5
                     With lobjChallanBudgetDetails
-                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, loUpdate, Me.mlChallanID)
-                        .ValueID = loUpdate
+                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
+                        .ValueID = llSlotNo
                         .ChallanID = CLng(Me.mlChallanID)
                         .Amount = Me.mdScrutinyAmount
                         .BudgetID = CNSTScrutinyAmount
@@ -767,8 +767,8 @@ Public Class LORRETORChallanDetails
                     End With
                 Case 6
                     With lobjChallanBudgetDetails
-                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, loUpdate, Me.mlChallanID)
-                        .ValueID = loUpdate
+                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
+                        .ValueID = llSlotNo
                         .ChallanID = CLng(Me.mlChallanID)
                         .Amount = Me.mdDevelopmentCharges
                         .BudgetID = CNSTDevelopmentCharges
@@ -780,8 +780,8 @@ Public Class LORRETORChallanDetails
                     End With
                 Case 7
                     With lobjChallanBudgetDetails
-                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, loUpdate, Me.mlChallanID)
-                        .ValueID = loUpdate
+                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
+                        .ValueID = llSlotNo
                         .ChallanID = CLng(Me.mlChallanID)
                         .Amount = Me.mdBalconyCharges
                         .BudgetID = CNSTBalconyCharges
@@ -793,8 +793,8 @@ Public Class LORRETORChallanDetails
                     End With
                 Case 8
                     With lobjChallanBudgetDetails
-                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, loUpdate, Me.mlChallanID)
-                        .ValueID = loUpdate
+                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
+                        .ValueID = llSlotNo
                         .ChallanID = CLng(Me.mlChallanID)
                         .Amount = Me.mdStaircaseCharges
                         .BudgetID = CNSTStaircaseCharges
@@ -806,8 +806,8 @@ Public Class LORRETORChallanDetails
                     End With
                 Case 9
                     With lobjChallanBudgetDetails
-                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, loUpdate, Me.mlChallanID)
-                        .ValueID = loUpdate
+                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
+                        .ValueID = llSlotNo
                         .ChallanID = CLng(Me.mlChallanID)
                         .Amount = Me.mdPassageCharges
                         .BudgetID = CNSTPassageCharges
@@ -819,8 +819,8 @@ Public Class LORRETORChallanDetails
                     End With
                 Case 10
                     With lobjChallanBudgetDetails
-                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, loUpdate, Me.mlChallanID)
-                        .ValueID = loUpdate
+                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
+                        .ValueID = llSlotNo
                         .ChallanID = CLng(Me.mlChallanID)
                         .Amount = Me.mdHardshipCharges
                         .BudgetID = CNSTHardShipCharges
@@ -832,8 +832,8 @@ Public Class LORRETORChallanDetails
                     End With
                 Case 11
                     With lobjChallanBudgetDetails
-                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, loUpdate, Me.mlChallanID)
-                        .ValueID = loUpdate
+                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
+                        .ValueID = llSlotNo
                         .ChallanID = CLng(Me.mlChallanID)
                         .Amount = Me.mdLiftMachineRoomCharges
                         .BudgetID = CNSTLiftMachineRoomCharges
@@ -845,8 +845,8 @@ Public Class LORRETORChallanDetails
                     End With
                 Case 12
                     With lobjChallanBudgetDetails
-                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, loUpdate, Me.mlChallanID)
-                        .ValueID = loUpdate
+                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
+                        .ValueID = llSlotNo
                         .ChallanID = CLng(Me.mlChallanID)
                         .Amount = Me.mdRadaRodaChrges
                         .BudgetID = CNSTRadaRodaChrges
@@ -858,8 +858,8 @@ Public Class LORRETORChallanDetails
                     End With
                 Case 13
                     With lobjChallanBudgetDetails
-                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, loUpdate, Me.mlChallanID)
-                        .ValueID = loUpdate
+                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
+                        .ValueID = llSlotNo
                         .ChallanID = CLng(Me.mlChallanID)
                         .Amount = Me.mdBasementChrges
                         .BudgetID = CNSTBasementChrges
@@ -880,8 +880,8 @@ Public Class LORRETORChallanDetails
                         liBudgetCode = 0
                     End If
                     With lobjChallanBudgetDetails
-                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, loUpdate, Me.mlChallanID)
-                        .ValueID = loUpdate
+                        lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
+                        .ValueID = llSlotNo
                         .ChallanID = CLng(Me.mlChallanID)
                         .Amount = Me.mdRadaRodaComboChrges
                         .BudgetID = CLng(liBudgetCode)

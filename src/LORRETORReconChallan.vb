@@ -122,7 +122,7 @@ Public Class LORRETORReconChallan
     Public Function CreateReconciliationChallan()
         Dim lbTransBegun As Boolean
         Dim lsSql As String
-        Dim llResult As Long
+        Dim llSrNo As Long
         Try
             ' The flag from BeginTrans goes to both CommitTrans and RollBackTrans, so both paths
             ' must keep using this same variable.
@@ -133,7 +133,7 @@ Public Class LORRETORReconChallan
                         vbCrLf & " DraftChqNo, BankName, BranchName, ChallanAmount, PaymentDate, " & _
                         vbCrLf & " ReconcileDate, DeptType"
             lsSql = lsSql & ")" & vbCrLf & _
-                    "VALUES(" & llResult & "," & mlChallanId & "," & mlProposalID & "," & _
+                    "VALUES(" & llSrNo & "," & mlChallanId & "," & mlProposalID & "," & _
                     vbCrLf & GetQuote(msChallanNo, False) & "," & vbCrLf & GetQuote(msPaymentMode, False) & "," & GetQuote(msDraftChqNo, False) & "," & vbCrLf & _
                             GetQuote(msBankName, False) & "," & GetQuote(msBranchName, False) & "," & vbCrLf & mdChallanAmount & "," & _
                             GetQuote(mdtPaymentDate, False) & "," & vbCrLf & _
