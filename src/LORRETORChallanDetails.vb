@@ -344,69 +344,69 @@ Public Class LORRETORChallanDetails
             ' The head string must be "number@@name" with an integer before the separator. For
             ' "12@@Building Fee" the code is 12 and the name is "Building Fee". Code, name and
             ' type must all match one master row.
-            liBudgetID = CInt(Mid(Me.msChargesHead1, 1, InStr(1, Me.msChargesHead1, "@@") - 1))
+            liBudgetCode = CInt(Mid(Me.msChargesHead1, 1, InStr(1, Me.msChargesHead1, "@@") - 1))
             lsBudgetName = Mid(Me.msChargesHead1, InStr(1, Me.msChargesHead1, "@@") + 2, Len(Me.msChargesHead1))
             ' Argument order matters. The parsed code goes in as piBudgetCode, and the master Id
-            ' comes back in liBudgetCode, which is the value the budget line stores.
-            Call GetBudgetCode(liBudgetID, lsBudgetName, liBudgetCode, lsBudgetHeadType)
+            ' comes back in liBudgetID, which is the value the budget line stores.
+            Call GetBudgetCode(liBudgetCode, lsBudgetName, liBudgetID, lsBudgetHeadType)
         Else
-            liBudgetCode = 0
+            liBudgetID = 0
         End If
         ' Zero means no head was given, so this slot gets no budget line.
-        If liBudgetCode <> 0 Then
+        If liBudgetID <> 0 Then
             With lobjChallanBudgetDetails
                 .ValueID = 1
                 .ChallanID = Me.mlChallanID
-                .BudgetID = CLng(liBudgetCode)
+                .BudgetID = CLng(liBudgetID)
                 .Amount = Me.mdAmount1
                 Call .CreateBudgetChallanDetails
             End With
         End If
         If Len(Trim(Me.msChargesHead2)) > 0 Then
-            liBudgetID = CInt(Mid(Me.msChargesHead2, 1, InStr(1, Me.msChargesHead2, "@@") - 1))
+            liBudgetCode = CInt(Mid(Me.msChargesHead2, 1, InStr(1, Me.msChargesHead2, "@@") - 1))
             lsBudgetName = Mid(Me.msChargesHead2, InStr(1, Me.msChargesHead2, "@@") + 2, Len(Me.msChargesHead2))
-            Call GetBudgetCode(liBudgetID, lsBudgetName, liBudgetCode, lsBudgetHeadType)
+            Call GetBudgetCode(liBudgetCode, lsBudgetName, liBudgetID, lsBudgetHeadType)
         Else
-            liBudgetCode = 0
+            liBudgetID = 0
         End If
-        If liBudgetCode <> 0 Then
+        If liBudgetID <> 0 Then
             With lobjChallanBudgetDetails
                 .ValueID = 2
                 .ChallanID = Me.mlChallanID
-                .BudgetID = CLng(liBudgetCode)
+                .BudgetID = CLng(liBudgetID)
                 .Amount = Me.mdAmount2
                 Call .CreateBudgetChallanDetails()
             End With
         End If
 
         If Len(Trim(Me.msChargesHead3)) > 0 Then
-            liBudgetID = CInt(Mid(Me.msChargesHead3, 1, InStr(1, Me.msChargesHead3, "@@") - 1))
+            liBudgetCode = CInt(Mid(Me.msChargesHead3, 1, InStr(1, Me.msChargesHead3, "@@") - 1))
             lsBudgetName = Mid(Me.msChargesHead3, InStr(1, Me.msChargesHead3, "@@") + 2, Len(Me.msChargesHead3))
-            Call GetBudgetCode(liBudgetID, lsBudgetName, liBudgetCode, lsBudgetHeadType)
+            Call GetBudgetCode(liBudgetCode, lsBudgetName, liBudgetID, lsBudgetHeadType)
         Else
-            liBudgetCode = 0
+            liBudgetID = 0
         End If
-        If liBudgetCode <> 0 Then
+        If liBudgetID <> 0 Then
             With lobjChallanBudgetDetails
                 .ValueID = 3
                 .ChallanID = Me.mlChallanID
-                .BudgetID = CLng(liBudgetCode)
+                .BudgetID = CLng(liBudgetID)
                 .Amount = Me.mdAmount3
                 Call .CreateBudgetChallanDetails()
             End With
         End If
         If Len(Trim(Me.msChargesHead4)) > 0 Then
-            liBudgetID = CInt(Mid(Me.msChargesHead4, 1, InStr(1, Me.msChargesHead4, "@@") - 1))
+            liBudgetCode = CInt(Mid(Me.msChargesHead4, 1, InStr(1, Me.msChargesHead4, "@@") - 1))
             lsBudgetName = Mid(Me.msChargesHead4, InStr(1, Me.msChargesHead4, "@@") + 2, Len(Me.msChargesHead4))
-            Call GetBudgetCode(liBudgetID, lsBudgetName, liBudgetCode, lsBudgetHeadType)
+            Call GetBudgetCode(liBudgetCode, lsBudgetName, liBudgetID, lsBudgetHeadType)
         Else
-            liBudgetCode = 0
+            liBudgetID = 0
         End If
-        If liBudgetCode <> 0 Then
+        If liBudgetID <> 0 Then
             With lobjChallanBudgetDetails
                 .ValueID = 4
                 .ChallanID = Me.mlChallanID
-                .BudgetID = CLng(liBudgetCode)
+                .BudgetID = CLng(liBudgetID)
                 .Amount = Me.mdAmount4
                 Call .CreateBudgetChallanDetails()
             End With
@@ -497,18 +497,18 @@ Public Class LORRETORChallanDetails
 
         'Rada / Roda New 
         If Len(Trim(Me.msRadaRodaComboHead)) > 0 Then
-            liBudgetID = CInt(Mid(Me.msRadaRodaComboHead, 1, InStr(1, Me.msRadaRodaComboHead, "@@") - 1))
+            liBudgetCode = CInt(Mid(Me.msRadaRodaComboHead, 1, InStr(1, Me.msRadaRodaComboHead, "@@") - 1))
             lsBudgetName = Mid(Me.msRadaRodaComboHead, InStr(1, Me.msRadaRodaComboHead, "@@") + 2, Len(Me.msRadaRodaComboHead))
             ' The combo head is always looked up as type "R", whatever BudgetHeadType holds.
-            Call GetBudgetCode(liBudgetID, lsBudgetName, liBudgetCode, "R")
+            Call GetBudgetCode(liBudgetCode, lsBudgetName, liBudgetID, "R")
         Else
-            liBudgetCode = 0
+            liBudgetID = 0
         End If
-        If liBudgetCode <> 0 Then
+        If liBudgetID <> 0 Then
             With lobjChallanBudgetDetails
                 .ValueID = 14
                 .ChallanID = Me.mlChallanID
-                .BudgetID = CLng(liBudgetCode)
+                .BudgetID = CLng(liBudgetID)
                 .Amount = Me.mdRadaRodaComboChrges
                 Call .CreateBudgetChallanDetails()
             End With
@@ -666,11 +666,11 @@ Public Class LORRETORChallanDetails
             Select Case liCount
                 Case 1
                     If Len(Trim(Me.msChargesHead1)) > 0 Then
-                        liBudgetID = CInt(Mid(Me.msChargesHead1, 1, InStr(1, Me.msChargesHead1, "@@") - 1))
+                        liBudgetCode = CInt(Mid(Me.msChargesHead1, 1, InStr(1, Me.msChargesHead1, "@@") - 1))
                         lsBudgetName = Mid(Me.msChargesHead1, InStr(1, Me.msChargesHead1, "@@") + 2, Len(Me.msChargesHead1))
-                        Call GetBudgetCode(liBudgetID, lsBudgetName, liBudgetCode, lsBudgetHeadType)
+                        Call GetBudgetCode(liBudgetCode, lsBudgetName, liBudgetID, lsBudgetHeadType)
                     Else
-                        liBudgetCode = 0
+                        liBudgetID = 0
                     End If
                     With lobjChallanBudgetDetails
                         ' The slot's existing line is fetched by challan and slot number before
@@ -679,7 +679,7 @@ Public Class LORRETORChallanDetails
                         .ValueID = llSlotNo
                         .ChallanID = CLng(Me.mlChallanID)
                         .Amount = Me.mdAmount1
-                        .BudgetID = CLng(liBudgetCode)
+                        .BudgetID = CLng(liBudgetID)
                         ' Unlike slots 5 to 13, free heads are inserted even when the amount is
                         ' zero.
                         If liValueID = 0 Then
@@ -690,18 +690,18 @@ Public Class LORRETORChallanDetails
                     End With
                 Case 2
                     If Len(Trim(Me.msChargesHead2)) > 0 Then
-                        liBudgetID = CInt(Mid(Me.msChargesHead2, 1, InStr(1, Me.msChargesHead2, "@@") - 1))
+                        liBudgetCode = CInt(Mid(Me.msChargesHead2, 1, InStr(1, Me.msChargesHead2, "@@") - 1))
                         lsBudgetName = Mid(Me.msChargesHead2, InStr(1, Me.msChargesHead2, "@@") + 2, Len(Me.msChargesHead2))
-                        Call GetBudgetCode(liBudgetID, lsBudgetName, liBudgetCode, lsBudgetHeadType)
+                        Call GetBudgetCode(liBudgetCode, lsBudgetName, liBudgetID, lsBudgetHeadType)
                     Else
-                        liBudgetCode = 0
+                        liBudgetID = 0
                     End If
                     With lobjChallanBudgetDetails
                         lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
                         .ValueID = llSlotNo
                         .ChallanID = CLng(Me.mlChallanID)
                         .Amount = Me.mdAmount2
-                        .BudgetID = CLng(liBudgetCode)
+                        .BudgetID = CLng(liBudgetID)
                         If liValueID = 0 Then
                             Call .CreateBudgetChallanDetails
                         Else
@@ -710,18 +710,18 @@ Public Class LORRETORChallanDetails
                     End With
                 Case 3
                     If Len(Trim(Me.msChargesHead3)) > 0 Then
-                        liBudgetID = CInt(Mid(Me.msChargesHead3, 1, InStr(1, Me.msChargesHead3, "@@") - 1))
+                        liBudgetCode = CInt(Mid(Me.msChargesHead3, 1, InStr(1, Me.msChargesHead3, "@@") - 1))
                         lsBudgetName = Mid(Me.msChargesHead3, InStr(1, Me.msChargesHead3, "@@") + 2, Len(Me.msChargesHead3))
-                        Call GetBudgetCode(liBudgetID, lsBudgetName, liBudgetCode, lsBudgetHeadType)
+                        Call GetBudgetCode(liBudgetCode, lsBudgetName, liBudgetID, lsBudgetHeadType)
                     Else
-                        liBudgetCode = 0
+                        liBudgetID = 0
                     End If
                     With lobjChallanBudgetDetails
                         lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
                         .ValueID = llSlotNo
                         .ChallanID = CLng(Me.mlChallanID)
                         .Amount = Me.mdAmount3
-                        .BudgetID = CLng(liBudgetCode)
+                        .BudgetID = CLng(liBudgetID)
                         If liValueID = 0 Then
                             Call .CreateBudgetChallanDetails
                         Else
@@ -730,18 +730,18 @@ Public Class LORRETORChallanDetails
                     End With
                 Case 4
                     If Len(Trim(Me.msChargesHead4)) > 0 Then
-                        liBudgetID = CInt(Mid(Me.msChargesHead4, 1, InStr(1, Me.msChargesHead4, "@@") - 1))
+                        liBudgetCode = CInt(Mid(Me.msChargesHead4, 1, InStr(1, Me.msChargesHead4, "@@") - 1))
                         lsBudgetName = Mid(Me.msChargesHead4, InStr(1, Me.msChargesHead4, "@@") + 2, Len(Me.msChargesHead4))
-                        Call GetBudgetCode(liBudgetID, lsBudgetName, liBudgetCode, lsBudgetHeadType)
+                        Call GetBudgetCode(liBudgetCode, lsBudgetName, liBudgetID, lsBudgetHeadType)
                     Else
-                        liBudgetCode = 0
+                        liBudgetID = 0
                     End If
                     With lobjChallanBudgetDetails
                         lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
                         .ValueID = llSlotNo
                         .ChallanID = CLng(Me.mlChallanID)
                         .Amount = Me.mdAmount4
-                        .BudgetID = CLng(liBudgetCode)
+                        .BudgetID = CLng(liBudgetID)
                         If liValueID = 0 Then
                             Call .CreateBudgetChallanDetails
                         Else
@@ -873,18 +873,18 @@ Public Class LORRETORChallanDetails
                 ' BudgetHeadType.
                 Case 14
                     If Len(Trim(Me.msRadaRodaComboHead)) > 0 Then
-                        liBudgetID = CInt(Mid(Me.msRadaRodaComboHead, 1, InStr(1, Me.msRadaRodaComboHead, "@@") - 1))
+                        liBudgetCode = CInt(Mid(Me.msRadaRodaComboHead, 1, InStr(1, Me.msRadaRodaComboHead, "@@") - 1))
                         lsBudgetName = Mid(Me.msRadaRodaComboHead, InStr(1, Me.msRadaRodaComboHead, "@@") + 2, Len(Me.msRadaRodaComboHead))
-                        Call GetBudgetCode(liBudgetID, lsBudgetName, liBudgetCode, "R")
+                        Call GetBudgetCode(liBudgetCode, lsBudgetName, liBudgetID, "R")
                     Else
-                        liBudgetCode = 0
+                        liBudgetID = 0
                     End If
                     With lobjChallanBudgetDetails
                         lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
                         .ValueID = llSlotNo
                         .ChallanID = CLng(Me.mlChallanID)
                         .Amount = Me.mdRadaRodaComboChrges
-                        .BudgetID = CLng(liBudgetCode)
+                        .BudgetID = CLng(liBudgetID)
                         If liValueID = 0 Then
                             Call .CreateBudgetChallanDetails
                         Else
