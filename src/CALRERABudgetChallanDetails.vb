@@ -226,8 +226,8 @@ Public Class CALRERABudgetChallanDetails
             lsSql.Append("SELECT ChallanID, BudgetID, Amount, Area from CALRERA_ChallanBudgetDetails ")
             ' Lets each optional filter start with AND.
             lsSql.Append(" Where 1 = 1 ")
-            lsSql.Append(IIf(plChallanID > 0, " AND ChallanId = " & CStr(plChallanID), " "))
-            lsSql.Append(IIf(plBudgetID > 0, " AND BudgetID = " & CStr(plBudgetID), " "))
+            lsSql.Append(IIf(plChallanID > 0, " AND ChallanId = " & plChallanID, " "))
+            lsSql.Append(IIf(plBudgetID > 0, " AND BudgetID = " & plBudgetID, " "))
             Dim ds As DataSet = clsDataAccessFunctions.GetData(lsSql.ToString, "", Nothing, "Datasource")
             For Each dRow In ds.Tables(0).Rows()
                 lo = New CALRERABudgetChallanDetails

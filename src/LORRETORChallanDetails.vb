@@ -357,7 +357,7 @@ Public Class LORRETORChallanDetails
             With lobjChallanBudgetDetails
                 .ValueID = 1
                 .ChallanID = Me.mlChallanID
-                .BudgetID = CLng(liBudgetID)
+                .BudgetID = liBudgetID
                 .Amount = Me.mdAmount1
                 Call .CreateBudgetChallanDetails
             End With
@@ -373,7 +373,7 @@ Public Class LORRETORChallanDetails
             With lobjChallanBudgetDetails
                 .ValueID = 2
                 .ChallanID = Me.mlChallanID
-                .BudgetID = CLng(liBudgetID)
+                .BudgetID = liBudgetID
                 .Amount = Me.mdAmount2
                 Call .CreateBudgetChallanDetails()
             End With
@@ -390,7 +390,7 @@ Public Class LORRETORChallanDetails
             With lobjChallanBudgetDetails
                 .ValueID = 3
                 .ChallanID = Me.mlChallanID
-                .BudgetID = CLng(liBudgetID)
+                .BudgetID = liBudgetID
                 .Amount = Me.mdAmount3
                 Call .CreateBudgetChallanDetails()
             End With
@@ -406,7 +406,7 @@ Public Class LORRETORChallanDetails
             With lobjChallanBudgetDetails
                 .ValueID = 4
                 .ChallanID = Me.mlChallanID
-                .BudgetID = CLng(liBudgetID)
+                .BudgetID = liBudgetID
                 .Amount = Me.mdAmount4
                 Call .CreateBudgetChallanDetails()
             End With
@@ -508,7 +508,7 @@ Public Class LORRETORChallanDetails
             With lobjChallanBudgetDetails
                 .ValueID = 14
                 .ChallanID = Me.mlChallanID
-                .BudgetID = CLng(liBudgetID)
+                .BudgetID = liBudgetID
                 .Amount = Me.mdRadaRodaComboChrges
                 Call .CreateBudgetChallanDetails()
             End With
@@ -609,16 +609,16 @@ Public Class LORRETORChallanDetails
                 Select Case liValueID
                     Case 1
                         .Amount1 = CDbl(lrsBudgetChallanDetails("Amount"))
-                        .ChargesHead1 = CStr(liBudgetCode) & "@@" & lsBudgetName
+                        .ChargesHead1 = liBudgetCode & "@@" & lsBudgetName
                     Case 2
                         .Amount2 = CDbl(lrsBudgetChallanDetails("Amount"))
-                        .ChargesHead2 = CStr(liBudgetCode) & "@@" & lsBudgetName
+                        .ChargesHead2 = liBudgetCode & "@@" & lsBudgetName
                     Case 3
                         .Amount3 = CDbl(lrsBudgetChallanDetails("Amount"))
-                        .ChargesHead3 = CStr(liBudgetCode) & "@@" & lsBudgetName
+                        .ChargesHead3 = liBudgetCode & "@@" & lsBudgetName
                     Case 4
                         .Amount4 = CDbl(lrsBudgetChallanDetails("Amount"))
-                        .ChargesHead4 = CStr(liBudgetCode) & "@@" & lsBudgetName
+                        .ChargesHead4 = liBudgetCode & "@@" & lsBudgetName
                     Case 5
                         .ScrutinyCharges = CDbl(lrsBudgetChallanDetails("Amount"))
                     Case 6
@@ -639,7 +639,7 @@ Public Class LORRETORChallanDetails
                         .BasementCharges = CDbl(lrsBudgetChallanDetails("Amount"))
                     Case 14
                         .RadaRodaComboCharges = CDbl(lrsBudgetChallanDetails("Amount"))
-                        .RadaRodaComboHead = CStr(liBudgetCode) & "@@" & lsBudgetName
+                        .RadaRodaComboHead = liBudgetCode & "@@" & lsBudgetName
                 End Select
             Next
         End With
@@ -677,9 +677,9 @@ Public Class LORRETORChallanDetails
                         ' its fields are set.
                         lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
                         .ValueID = llSlotNo
-                        .ChallanID = CLng(Me.mlChallanID)
+                        .ChallanID = Me.mlChallanID
                         .Amount = Me.mdAmount1
-                        .BudgetID = CLng(liBudgetID)
+                        .BudgetID = liBudgetID
                         ' Unlike slots 5 to 13, free heads are inserted even when the amount is
                         ' zero.
                         If liValueID = 0 Then
@@ -699,9 +699,9 @@ Public Class LORRETORChallanDetails
                     With lobjChallanBudgetDetails
                         lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
                         .ValueID = llSlotNo
-                        .ChallanID = CLng(Me.mlChallanID)
+                        .ChallanID = Me.mlChallanID
                         .Amount = Me.mdAmount2
-                        .BudgetID = CLng(liBudgetID)
+                        .BudgetID = liBudgetID
                         If liValueID = 0 Then
                             Call .CreateBudgetChallanDetails
                         Else
@@ -719,9 +719,9 @@ Public Class LORRETORChallanDetails
                     With lobjChallanBudgetDetails
                         lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
                         .ValueID = llSlotNo
-                        .ChallanID = CLng(Me.mlChallanID)
+                        .ChallanID = Me.mlChallanID
                         .Amount = Me.mdAmount3
-                        .BudgetID = CLng(liBudgetID)
+                        .BudgetID = liBudgetID
                         If liValueID = 0 Then
                             Call .CreateBudgetChallanDetails
                         Else
@@ -739,9 +739,9 @@ Public Class LORRETORChallanDetails
                     With lobjChallanBudgetDetails
                         lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
                         .ValueID = llSlotNo
-                        .ChallanID = CLng(Me.mlChallanID)
+                        .ChallanID = Me.mlChallanID
                         .Amount = Me.mdAmount4
-                        .BudgetID = CLng(liBudgetID)
+                        .BudgetID = liBudgetID
                         If liValueID = 0 Then
                             Call .CreateBudgetChallanDetails
                         Else
@@ -752,7 +752,7 @@ Public Class LORRETORChallanDetails
                     With lobjChallanBudgetDetails
                         lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
                         .ValueID = llSlotNo
-                        .ChallanID = CLng(Me.mlChallanID)
+                        .ChallanID = Me.mlChallanID
                         .Amount = Me.mdScrutinyAmount
                         .BudgetID = CNSTScrutinyAmount
                         If liValueID = 0 Then
@@ -769,7 +769,7 @@ Public Class LORRETORChallanDetails
                     With lobjChallanBudgetDetails
                         lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
                         .ValueID = llSlotNo
-                        .ChallanID = CLng(Me.mlChallanID)
+                        .ChallanID = Me.mlChallanID
                         .Amount = Me.mdDevelopmentCharges
                         .BudgetID = CNSTDevelopmentCharges
                         If liValueID = 0 Then
@@ -782,7 +782,7 @@ Public Class LORRETORChallanDetails
                     With lobjChallanBudgetDetails
                         lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
                         .ValueID = llSlotNo
-                        .ChallanID = CLng(Me.mlChallanID)
+                        .ChallanID = Me.mlChallanID
                         .Amount = Me.mdBalconyCharges
                         .BudgetID = CNSTBalconyCharges
                         If liValueID = 0 Then
@@ -795,7 +795,7 @@ Public Class LORRETORChallanDetails
                     With lobjChallanBudgetDetails
                         lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
                         .ValueID = llSlotNo
-                        .ChallanID = CLng(Me.mlChallanID)
+                        .ChallanID = Me.mlChallanID
                         .Amount = Me.mdStaircaseCharges
                         .BudgetID = CNSTStaircaseCharges
                         If liValueID = 0 Then
@@ -808,7 +808,7 @@ Public Class LORRETORChallanDetails
                     With lobjChallanBudgetDetails
                         lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
                         .ValueID = llSlotNo
-                        .ChallanID = CLng(Me.mlChallanID)
+                        .ChallanID = Me.mlChallanID
                         .Amount = Me.mdPassageCharges
                         .BudgetID = CNSTPassageCharges
                         If liValueID = 0 Then
@@ -821,7 +821,7 @@ Public Class LORRETORChallanDetails
                     With lobjChallanBudgetDetails
                         lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
                         .ValueID = llSlotNo
-                        .ChallanID = CLng(Me.mlChallanID)
+                        .ChallanID = Me.mlChallanID
                         .Amount = Me.mdHardshipCharges
                         .BudgetID = CNSTHardShipCharges
                         If liValueID = 0 Then
@@ -834,7 +834,7 @@ Public Class LORRETORChallanDetails
                     With lobjChallanBudgetDetails
                         lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
                         .ValueID = llSlotNo
-                        .ChallanID = CLng(Me.mlChallanID)
+                        .ChallanID = Me.mlChallanID
                         .Amount = Me.mdLiftMachineRoomCharges
                         .BudgetID = CNSTLiftMachineRoomCharges
                         If liValueID = 0 Then
@@ -847,7 +847,7 @@ Public Class LORRETORChallanDetails
                     With lobjChallanBudgetDetails
                         lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
                         .ValueID = llSlotNo
-                        .ChallanID = CLng(Me.mlChallanID)
+                        .ChallanID = Me.mlChallanID
                         .Amount = Me.mdRadaRodaChrges
                         .BudgetID = CNSTRadaRodaChrges
                         If liValueID = 0 Then
@@ -860,7 +860,7 @@ Public Class LORRETORChallanDetails
                     With lobjChallanBudgetDetails
                         lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
                         .ValueID = llSlotNo
-                        .ChallanID = CLng(Me.mlChallanID)
+                        .ChallanID = Me.mlChallanID
                         .Amount = Me.mdBasementChrges
                         .BudgetID = CNSTBasementChrges
                         If liValueID = 0 Then
@@ -882,9 +882,9 @@ Public Class LORRETORChallanDetails
                     With lobjChallanBudgetDetails
                         lobjChallanBudgetDetails = .GetBudgetChallanDetails(1, liValueID, llSlotNo, Me.mlChallanID)
                         .ValueID = llSlotNo
-                        .ChallanID = CLng(Me.mlChallanID)
+                        .ChallanID = Me.mlChallanID
                         .Amount = Me.mdRadaRodaComboChrges
-                        .BudgetID = CLng(liBudgetID)
+                        .BudgetID = liBudgetID
                         If liValueID = 0 Then
                             Call .CreateBudgetChallanDetails
                         Else

@@ -259,7 +259,7 @@ Public Class LORRETORChallanNew
 
             sInsSQL = sInsSQL & ")" & vbCrLf & "VALUES("
             sInsSQL = sInsSQL & GetQuote(msBCP_No, False) & "," & GetQuote(msArea, False) & "," & GetQuote(msOwner_Name, False) & "," & GetQuote(msArchitect_Name, False) & "," & GetQuote(msAddress, False) & "," & GetQuote(msDeptType, False) & ","
-            sInsSQL = sInsSQL & CStr(mlChallanId) & "," & CStr(mlPropId) & "," & GetQuote(mdtCreatedOn, False) & "," & GetQuote(mdtLastModified, False) & "," & CStr(mlCreatorClsId) & "," & CStr(mlCreatorId) & "," & GetQuote(msChallanNo, False) & "," & GetQuote(mdtChallandate, False) & "," & GetQuote(msChallanType, False) & "," & CStr(mdTotalChallanAmount) & "," & CStr(mdTotalRadaRodaCharges) & "," & GetQuote(msPaymentMode, False) & "," & GetQuote(msChqDDNo, False) & "," & GetQuote(msBranchName, False) & "," & GetQuote(msBankName, False) & "," & GetQuote(mdtPaymentDate, False)
+            sInsSQL = sInsSQL & mlChallanId & "," & mlPropId & "," & GetQuote(mdtCreatedOn, False) & "," & GetQuote(mdtLastModified, False) & "," & mlCreatorClsId & "," & mlCreatorId & "," & GetQuote(msChallanNo, False) & "," & GetQuote(mdtChallandate, False) & "," & GetQuote(msChallanType, False) & "," & mdTotalChallanAmount & "," & mdTotalRadaRodaCharges & "," & GetQuote(msPaymentMode, False) & "," & GetQuote(msChqDDNo, False) & "," & GetQuote(msBranchName, False) & "," & GetQuote(msBankName, False) & "," & GetQuote(mdtPaymentDate, False)
 
             sInsSQL = sInsSQL & ")"
 
@@ -297,11 +297,11 @@ Public Class LORRETORChallanNew
             "FROM BPPMC_TemplateChallan "
 
             If mlProposalID <> 0 Then
-                sSQL = sSQL & " WHERE ProposalID = " & CStr(mlProposalID)
+                sSQL = sSQL & " WHERE ProposalID = " & mlProposalID
             End If
 
             If mlProposalID = 0 Then
-                sSQL = sSQL & " WHERE (ProposalID = " & CStr(mlProposalID) & " OR 1 = 1) AND "
+                sSQL = sSQL & " WHERE (ProposalID = " & mlProposalID & " OR 1 = 1) AND "
             End If
 
             If Not psChallanType = "ALL" Then
@@ -438,17 +438,17 @@ Public Class LORRETORChallanNew
             'Build the update query using all the properties. 
             sUpdSQL = "UPDATE BPPMC_TemplateChallan SET "
 
-            sUpdSQL = sUpdSQL & " ChallanId =  " & CStr(mlChallanId) & _
-                ", ProposalID =  " & CStr(mlPropId) & _
+            sUpdSQL = sUpdSQL & " ChallanId =  " & mlChallanId & _
+                ", ProposalID =  " & mlPropId & _
                 ", CreatedOn =  " & GetQuote(mdtCreatedOn, False) & _
                 ", LastModified =  " & GetQuote(mdtLastModified, False) & _
-                ", CreatorClsId =  " & CStr(mlCreatorClsId) & _
-                ", CreatorId =  " & CStr(mlCreatorId) & _
+                ", CreatorClsId =  " & mlCreatorClsId & _
+                ", CreatorId =  " & mlCreatorId & _
                 ", ChallanNo =  " & GetQuote(msChallanNo, False) & _
                 ", Challandate =  " & GetQuote(mdtChallandate, False) & _
                 ", ChallanType =  " & GetQuote(msChallanType, False) & _
-                ", TotalChallanAmount =  " & CStr(mdTotalChallanAmount) & _
-                ", TotalRadaRodaCharges =  " & CStr(mdTotalRadaRodaCharges) & _
+                ", TotalChallanAmount =  " & mdTotalChallanAmount & _
+                ", TotalRadaRodaCharges =  " & mdTotalRadaRodaCharges & _
                 ", PaymentMode =  " & GetQuote(msPaymentMode, False) & _
                 ", ChqDDNo =  " & GetQuote(msChqDDNo, False) & _
                 ", BranchName =  " & GetQuote(msBranchName, False) & _
@@ -461,7 +461,7 @@ Public Class LORRETORChallanNew
                 ", Address =  " & GetQuote(msAddress, False) & _
                 ", DeptType =  " & GetQuote(msDeptType, False)
 
-            sUpdSQL = sUpdSQL & " WHERE ChallanId = " & CStr(mlChallanId)
+            sUpdSQL = sUpdSQL & " WHERE ChallanId = " & mlChallanId
             UpdateData(sUpdSQL, "DataSource")
 
             'Make changes to the persistence layer

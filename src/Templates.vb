@@ -52,7 +52,7 @@ Public Class NTFerfar
         Dim lbBeginTrans As Boolean
         Try
             'Insert data into NT_Ferfar Head
-            lsSQL.Append("INSERT INTO NT_FerfarHead").Append("(ProposalID, NoOfFerfar,").Append("FerfarRemarks) ").Append("VALUES (").Append(CStr(mlProposalID) & ", ").Append(CStr(mlNoOfFerfar) & ", ").Append(GetQuote(msFerfarRemarks, False) & ")")
+            lsSQL.Append("INSERT INTO NT_FerfarHead").Append("(ProposalID, NoOfFerfar,").Append("FerfarRemarks) ").Append("VALUES (").Append(mlProposalID & ", ").Append(mlNoOfFerfar & ", ").Append(GetQuote(msFerfarRemarks, False) & ")")
 
             lbBeginTrans = BeginTrans("TCDataSource")
 
@@ -105,7 +105,7 @@ Public Class NTFerfar
         Dim lbBeginTrans As Boolean
         Try
             'Update data in NT_FerfarHead
-            lsSQL.Append("UPDATE NT_FerfarHead ").Append("SET ProposalID = ").Append(CStr(mlProposalID) & ", ").Append("NoOfFerfar = ").Append(CStr(mlNoOfFerfar) & ", ").Append("FerfarRemarks = ").Append(GetQuote(msFerfarRemarks, False)).Append(" WHERE FerfarID = ").Append(mlFerfarID)
+            lsSQL.Append("UPDATE NT_FerfarHead ").Append("SET ProposalID = ").Append(mlProposalID & ", ").Append("NoOfFerfar = ").Append(mlNoOfFerfar & ", ").Append("FerfarRemarks = ").Append(GetQuote(msFerfarRemarks, False)).Append(" WHERE FerfarID = ").Append(mlFerfarID)
 
             lbBeginTrans = BeginTrans("TCDataSource")
 
@@ -135,7 +135,7 @@ Public Class NTFerfar
         Dim lbBeginTrans As Boolean
         Try
             ' Insert data into NT_Ferfar Details
-            lsSQL.Append("INSERT INTO NT_FerfarDetails").Append("(FerfarID, FerfarDetails) ").Append("VALUES (").Append(CStr(mlFerfarID) & ", ").Append(GetQuote(FerfarDetails, False) & ")")
+            lsSQL.Append("INSERT INTO NT_FerfarDetails").Append("(FerfarID, FerfarDetails) ").Append("VALUES (").Append(mlFerfarID & ", ").Append(GetQuote(FerfarDetails, False) & ")")
 
             lbBeginTrans = BeginTrans("TCDataSource")
 
@@ -241,7 +241,7 @@ Public Class NTFireNOC
         Dim lbBeginTrans As Boolean
         Try
             'Insert data into NT_FireNOC 
-            lsSQL.Append("INSERT INTO NT_FireNOC").Append("(ProposalID, OutwardNo,").Append("FireNOCDate, FireNOCRemarks) ").Append("VALUES (").Append(CStr(mlProposalID) & ", ").Append(GetQuote(msOutwardNo, False) & ", ").Append(GetQuote(mdFireNOCDate, False) & ", ").Append(GetQuote(msFireNOCRemarks, False) & ")")
+            lsSQL.Append("INSERT INTO NT_FireNOC").Append("(ProposalID, OutwardNo,").Append("FireNOCDate, FireNOCRemarks) ").Append("VALUES (").Append(mlProposalID & ", ").Append(GetQuote(msOutwardNo, False) & ", ").Append(GetQuote(mdFireNOCDate, False) & ", ").Append(GetQuote(msFireNOCRemarks, False) & ")")
 
             lbBeginTrans = BeginTrans("TCDataSource")
 
@@ -294,7 +294,7 @@ Public Class NTFireNOC
         Dim lbBeginTrans As Boolean
         Try
             'Update data in NT_FireNOC
-            lsSQL.Append("UPDATE NT_FireNOC ").Append("SET ProposalID = ").Append(CStr(mlProposalID) & ", ").Append("OutwardNo = ").Append(GetQuote(msOutwardNo, False) & ", ").Append("FireNOCDate = ").Append(GetQuote(mdFireNOCDate, False) & ", ").Append("FireNOCRemarks = ").Append(GetQuote(msFireNOCRemarks, False)).Append(" WHERE FireNOCID  = ").Append(mlFireNOCID)
+            lsSQL.Append("UPDATE NT_FireNOC ").Append("SET ProposalID = ").Append(mlProposalID & ", ").Append("OutwardNo = ").Append(GetQuote(msOutwardNo, False) & ", ").Append("FireNOCDate = ").Append(GetQuote(mdFireNOCDate, False) & ", ").Append("FireNOCRemarks = ").Append(GetQuote(msFireNOCRemarks, False)).Append(" WHERE FireNOCID  = ").Append(mlFireNOCID)
 
             lbBeginTrans = BeginTrans("TCDataSource")
             UpdateNTFireNOC = UpdateData(lsSQL.ToString, "TCDataSource")

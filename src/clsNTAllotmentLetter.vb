@@ -143,7 +143,7 @@ Public Class NTAllotmentLetter
         Dim lyNTAllotmentLetter As NTAllotmentLetter
 
         Try
-            lsSql.Append("SELECT AllotmentLetterID, ProposalID, NameOfSociety, AllotmentDate,").Append("Address, Area, PersonToAllot, ConditionInLetter,").Append("AllotmentLetterRemarks").Append(" FROM NT_AllotmentLetterSociety").Append(" WHERE ProposalID = " & CStr(plProposalID))
+            lsSql.Append("SELECT AllotmentLetterID, ProposalID, NameOfSociety, AllotmentDate,").Append("Address, Area, PersonToAllot, ConditionInLetter,").Append("AllotmentLetterRemarks").Append(" FROM NT_AllotmentLetterSociety").Append(" WHERE ProposalID = " & plProposalID)
             If plAllotmentLetterID <> 0 Then
                 lsSql.Append(" AND AllotmentLetterID = ").Append(plAllotmentLetterID)
             End If
