@@ -58,7 +58,6 @@ Public Class LORRETORBudgetChallanDetails
 
         Dim lbTransBegun As Boolean
         Dim lstrSQL As String
-        Dim llngRowsAffected As Int64
         Try
             lbTransBegun = BeginTrans("DataSource")
             lstrSQL = " Insert Into BPPMC_ChallanBudgetDetails (ValueID, ChallanID ,BudgetID,Amount "
@@ -66,7 +65,7 @@ Public Class LORRETORBudgetChallanDetails
             Me.mlBudgetID & "," & Me.mdAmount
             lstrSQL = lstrSQL & ")" & vbCrLf
 
-            llngRowsAffected = AddData(lstrSQL, "BPPMC_IdentityTable", "DataSource")
+            AddData(lstrSQL, "BPPMC_IdentityTable", "DataSource")
 
             CommitTrans(lbTransBegun, "DataSource")
             CreateBudgetChallanDetails = Me.mlChallanID
@@ -128,7 +127,6 @@ Public Class LORRETORBudgetChallanDetails
     Public Function UpdateBudgetChallanDetails()
         Dim lbTransBegun As Boolean
         Dim lstrSQL As String
-        Dim llngRowsAffected As Int64
         Try
             lbTransBegun = BeginTrans("DataSource")
             lstrSQL = "UPDATE BPPMC_ChallanBudgetDetails SET "
@@ -137,7 +135,7 @@ Public Class LORRETORBudgetChallanDetails
                             ", Amount = " & Me.mdAmount
             lstrSQL = lstrSQL & " WHERE ValueID = " & Me.mlValueID & _
                                  " AND ChallanID = " & Me.mlChallanID
-            llngRowsAffected = UpdateData(lstrSQL, "DataSource")
+            UpdateData(lstrSQL, "DataSource")
             CommitTrans(lbTransBegun, "DataSource")
         Catch ex As Exception
             RollBackTrans(lbTransBegun, "DataSource")

@@ -125,14 +125,13 @@ Public Class LORRETORBudgetChallanDetailsNew
     Public Function UpdateBudgetDetails()
         Dim lbTransBegun As Boolean
         Dim lstrSQL As String
-        Dim llngRowsAffected As Int64
         Try
             lbTransBegun = BeginTrans("DataSource")
             lstrSQL = "UPDATE BPPMC_ChallanBudgetDetails SET "
             lstrSQL = lstrSQL & " Amount  =  " & Me.mdAmount
 
             lstrSQL = lstrSQL & " WHERE BudgetID = " & Me.BudgetID & " AND ChallanID = " & Me.mlChallanID
-            llngRowsAffected = UpdateData(lstrSQL, "DataSource")
+            UpdateData(lstrSQL, "DataSource")
             CommitTrans(lbTransBegun, "DataSource")
         Catch ex As Exception
             RollBackTrans(lbTransBegun, "DataSource")

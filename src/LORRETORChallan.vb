@@ -366,7 +366,7 @@ Public Class LORRETORChallan
                                , Optional ByVal SortBy As SortOrder = SortOrder.Ascending)
 
         Dim loDataSet As DataSet
-        Dim lsSql, lsAnd As String
+        Dim lsSql As String
         Try
 
             lsSql = "SELECT   BCP_No, Area, Owner_Name, Architect_Name, Address, DeptType, " & vbCrLf & _

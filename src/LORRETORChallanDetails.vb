@@ -651,7 +651,6 @@ Public Class LORRETORChallanDetails
     ''' then carry BudgetID 0.
     ''' </summary>
     Public Function UpdateBudgetChallanDetails()
-        Dim lrsData As DataSet
         Dim liCount, liBudgetID, liBudgetCode, liValueID As Integer
         Dim llSlotNo As Long
         Dim lsBudgetHeadType, lsBudgetName As String

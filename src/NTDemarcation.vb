@@ -237,7 +237,6 @@ Public Class NTDemarcation
     Public Function GetNTDemarcationDetailsByID(ByVal plDemarcationID As Long) As DataTable
         '-------------------------------------------------------------------
         Dim lsSql As New Text.StringBuilder
-        Dim ldtNTDemarcationDetails As DataTable
         Dim ldtData As DataTable
 
         Try
@@ -248,9 +247,7 @@ Public Class NTDemarcation
             ldtData = clsDataAccessFunctions _
                     .GetData(lsSql.ToString, "", Nothing, "TCDataSource").Tables(0)
 
-            ldtNTDemarcationDetails = ldtData
-
-            Return ldtNTDemarcationDetails
+            Return ldtData
 
         Catch lex As Exception
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates" _

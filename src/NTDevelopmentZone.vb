@@ -101,7 +101,6 @@ Public Class NTDevelopmentZone
     End Function
     Public Function GetNTDevelopmentZoneDetailsByID(ByVal plZoneMapID As Long) As DataTable
         Dim lsSQL As New StringBuilder
-        Dim dtNTDevelopmentZoneDetails As DataTable
         Try
             lsSQL.Append("SELECT ZoneMapID, DemarcationID,").Append( _
             "OutwardNo, OutwardDate,").Append( _
@@ -109,8 +108,7 @@ Public Class NTDevelopmentZone
             "FROM NT_DevelopmentZoneDetails").Append(
             " WHERE ZoneMapID = ").Append(plZoneMapID)
             Dim dtTable As DataTable = clsDataAccessFunctions.GetData(lsSQL.ToString, "", Nothing, "TCDataSource").Tables(0)
-            dtNTDevelopmentZoneDetails = dtTable
-            Return dtNTDevelopmentZoneDetails
+            Return dtTable
         Catch ex As Exception
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTDevelopmentZone", "GetNTDevelopmentZoneDetailsByID", ex.Message)
         End Try
