@@ -75,17 +75,14 @@ Public Class clsEnums
 
         Dim sSortClause As String
         Try
-            '1
             If psSortCols.Trim <> "" Then
                 Dim sAscDesc As String = ""
                 sAscDesc = IIf(pbAscending = True, " ASC ", " DESC ")
-                '
                 sSortClause = Replace(psSortCols, ",", sAscDesc & ", ") & sAscDesc
                 MkSortClause = " Order By " & sSortClause
             End If
 
         Catch ex As Exception
-            '2
 
         Finally
         End Try
@@ -114,23 +111,18 @@ Public Class clsEnums
 
         Try
 
-            '1. localize
             sTempInputString = psInputString
 
             sTempInputString = sTempInputString.Trim
-            '2
 
             If sTempInputString.Length > 0 Then
-                '3
                 sbTempString.Append("'").Append(Replace(sTempInputString, "'", "''")).Append(IIf(pbIncludeWildCard = True, "%", "")).Append("'")
             Else
-                '4
                 sbTempString.Append("''")
             End If
 
             GetQuote = sbTempString.ToString
         Catch excep As Exception
-            '5
 
         Finally
         End Try
