@@ -90,12 +90,12 @@ Public Class clsEnums
 
     Public Shared Function GetDateRangeFilteration(ByVal pdtStartDate As Date, ByVal pdtEndDate As Date, ByVal psDatabaseFieldName As String, Optional ByVal psOperator As String = " AND ", Optional ByVal psRangeOperator As String = " BETWEEN ") As String
         Dim sSql As String = ""
-        Dim start_date As Date = #1/1/1900#
-        ' start_date is the 1900 sentinel. A filter is emitted only when either date differs from
+        Dim dtNoDate As Date = #1/1/1900#
+        ' dtNoDate is the 1900 sentinel. A filter is emitted only when either date differs from
         ' 1/1/1900. It starts with psOperator so it can follow an existing condition. An unset
         ' start becomes 1900-1-1 and an unset end the unquoted Date(GetDate()) expression.
-        If pdtStartDate <> #1/1/1900# Or pdtEndDate <> #1/1/1900# Then
-            sSql = sSql & " " & psOperator & psDatabaseFieldName & " " & psRangeOperator & " " & GetQuote(IIf(pdtStartDate = start_date, " 1900-1-1", pdtStartDate.ToString("yyyy-MM-dd"))) & " AND " & IIf(pdtEndDate = start_date, " Date(GetDate()) ", GetQuote(pdtEndDate.ToString("yyyy-MM-dd"))) & vbNewLine
+        If pdtStartDate <> dtNoDate Or pdtEndDate <> dtNoDate Then
+            sSql = sSql & " " & psOperator & psDatabaseFieldName & " " & psRangeOperator & " " & GetQuote(IIf(pdtStartDate = dtNoDate, " 1900-1-1", pdtStartDate.ToString("yyyy-MM-dd"))) & " AND " & IIf(pdtEndDate = dtNoDate, " Date(GetDate()) ", GetQuote(pdtEndDate.ToString("yyyy-MM-dd"))) & vbNewLine
         End If
         Return sSql
     End Function
