@@ -46,16 +46,16 @@ Public Class NTTaxClearance
 #Region "Private Functions"
     Private Function CreateNTTaxCertificateHead() As Long
         Dim loSQL As New StringBuilder()
-        Dim llRet As Boolean
+        Dim lbTransBegun As Boolean
         Try
             loSQL.Append("INSERT INTO NT_TaxCertificateHead").Append("(ProposalID, ExtractID,").Append("CertificateRemarks) ").Append("VALUES (").Append(mlProposalID & ", ")
             loSQL.Append(mlExtractID & ", ").Append(GetQuote(msCertificateRemarks) & ")")
-            llRet = BeginTrans("TCDataSource")
+            lbTransBegun = BeginTrans("TCDataSource")
             mlCertificateID = AddData(loSQL.ToString, "NT_TaxCertificateHead", "TCDataSource")
             CreateNTTaxCertificateHead = mlCertificateID
-            CommitTrans(llRet, "TCDataSource")
+            CommitTrans(lbTransBegun, "TCDataSource")
         Catch expErr As Exception
-            RollBackTrans(llRet, "TCDataSource")
+            RollBackTrans(lbTransBegun, "TCDataSource")
             CreateNTTaxCertificateHead = 0
             mlCertificateID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTaxCertificate", "CreateNTTaxCertificateHead", expErr.Message)
@@ -94,17 +94,17 @@ Public Class NTTaxClearance
     End Sub
     Private Function UpdateNTTaxCertificateHead()
         Dim loSQL As New StringBuilder()
-        Dim llRet As Boolean
+        Dim lbTransBegun As Boolean
         Try
             loSQL.Append("UPDATE NT_TaxCertificateHead ").Append("SET ProposalID = ").Append(mlProposalID & ", ")
             loSQL.Append("ExtractID = ").Append(mlExtractID & ", ").Append("CertificateRemarks = ").Append(GetQuote(msCertificateRemarks))
             loSQL.Append(" WHERE CertificateID = ").Append(mlCertificateID)
-            llRet = BeginTrans("TCDataSource")
+            lbTransBegun = BeginTrans("TCDataSource")
             UpdateNTTaxCertificateHead = UpdateData(loSQL.ToString, "TCDataSource")
-            CommitTrans(llRet, "TCDataSource")
+            CommitTrans(lbTransBegun, "TCDataSource")
 
         Catch expErr As Exception
-            RollBackTrans(llRet, "TCDataSource")
+            RollBackTrans(lbTransBegun, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTaxCertificate", "UpdateNTTaxCertificateHead", expErr.Message)
         End Try
     End Function
@@ -117,16 +117,16 @@ Public Class NTTaxClearance
     End Function
     Public Function CreateNTTaxCertificateDetails(ByVal OwnerID As Long, ByVal OutwardNo As String, ByVal OutwardDate As Date, ByVal ValidTillDate As Date)
         Dim loSQL As New StringBuilder()
-        Dim llRet As Boolean
+        Dim lbTransBegun As Boolean
         Try
             loSQL.Append("INSERT INTO NT_TaxClearanceDetails").Append("(CertificateID, OwnerID,").Append("OutwardNo, OutwardDate,")
             loSQL.Append("ValidTillDate) ").Append("VALUES (").Append(mlCertificateID & ", ").Append(OwnerID & ", ").Append(GetQuote(OutwardNo) & ", ")
             loSQL.Append(GetQuote(OutwardDate) & ", ").Append(GetQuote(ValidTillDate) & ")")
-            llRet = BeginTrans("TCDataSource")
+            lbTransBegun = BeginTrans("TCDataSource")
             CreateNTTaxCertificateDetails = AddData(loSQL.ToString, "NT_TaxClearanceDetails", "TCDataSource")
-            CommitTrans(llRet, "TCDataSource")
+            CommitTrans(lbTransBegun, "TCDataSource")
         Catch expErr As Exception
-            RollBackTrans(llRet, "TCDataSource")
+            RollBackTrans(lbTransBegun, "TCDataSource")
             CreateNTTaxCertificateDetails = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTaxCertificate", "CreateNTTaxCertificateDetails", expErr.Message)
         End Try
@@ -145,17 +145,17 @@ Public Class NTTaxClearance
     End Function
     Public Function UpdateNTTaxCertificateDetails(ByVal OwnerID As Long, ByVal OutwardNo As String, ByVal OutwardDate As Date, ByVal ValidTillDate As Date)
         Dim loSQL As New StringBuilder()
-        Dim llRet As Boolean
+        Dim lbTransBegun As Boolean
         Try
             loSQL.Append("UPDATE NT_TaxClearanceDetails ").Append("SET OutwardNo = ").Append(GetQuote(OutwardNo) & ", ")
             loSQL.Append("OutwardDate = ").Append(GetQuote(OutwardDate) & ", ").Append("ValidTillDate = ").Append(GetQuote(ValidTillDate))
             loSQL.Append(" WHERE CertificateID = ").Append(mlCertificateID).Append(" AND OwnerID = ").Append(OwnerID)
-            llRet = BeginTrans("TCDataSource")
+            lbTransBegun = BeginTrans("TCDataSource")
             UpdateData(loSQL.ToString, "TCDataSource")
-            CommitTrans(llRet, "TCDataSource")
+            CommitTrans(lbTransBegun, "TCDataSource")
 
         Catch expErr As Exception
-            RollBackTrans(llRet, "TCDataSource")
+            RollBackTrans(lbTransBegun, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTaxCertificate", "UpdateNTTaxCertificateDetails", expErr.Message)
         End Try
     End Function

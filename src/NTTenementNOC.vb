@@ -55,16 +55,16 @@ Public Class NTTenementNOC
 #Region "Private Functions"
     Private Function CreateNTTenementNOC()
         Dim loSQL As New StringBuilder()
-        Dim llRet As Boolean
+        Dim lbTransBegun As Boolean
         Try
             loSQL.Append("INSERT INTO NT_TenementNOC").Append("(ProposalID, TenementNOCDate,").Append("IsNOCGivenAllTenements,TenementNOCRemarks) ").Append("VALUES (").Append(mlProposalID & ", ")
             loSQL.Append(GetQuote(mdTenementNOCDate) & ", ").Append(mbIsNOCGivenAllTenements & ", ").Append(GetQuote(msTenementNOCRemarks) & ")")
-            llRet = BeginTrans("TCDataSource")
+            lbTransBegun = BeginTrans("TCDataSource")
             mlTenementNOCID = AddData(loSQL.ToString, "NT_TenementNOC", "TCDataSource")
             CreateNTTenementNOC = mlTenementNOCID
-            CommitTrans(llRet, "TCDataSource")
+            CommitTrans(lbTransBegun, "TCDataSource")
         Catch expErr As Exception
-            RollBackTrans(llRet, "TCDataSource")
+            RollBackTrans(lbTransBegun, "TCDataSource")
             CreateNTTenementNOC = 0
             mlTenementNOCID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTenementNOC", "CreateNTTenementNOC", expErr.Message)
@@ -104,17 +104,17 @@ Public Class NTTenementNOC
     End Sub
     Private Function UpdateNTTenementNOC()
         Dim loSQL As New StringBuilder()
-        Dim llRet As Boolean
+        Dim lbTransBegun As Boolean
         Try
             loSQL.Append("UPDATE NT_TenementNOC ").Append("SET ProposalID = ").Append(mlProposalID & ", ").Append("TenementNOCDate = ").Append(GetQuote(mdTenementNOCDate) & ", ")
             loSQL.Append("IsNOCGivenAllTenements = ").Append(mbIsNOCGivenAllTenements & ", ").Append("TenementNOCRemarks = ").Append(GetQuote(msTenementNOCRemarks))
             loSQL.Append(" WHERE TenementNOCID = ").Append(mlTenementNOCID)
-            llRet = BeginTrans("TCDataSource")
+            lbTransBegun = BeginTrans("TCDataSource")
             UpdateNTTenementNOC = UpdateData(loSQL.ToString, "TCDataSource")
-            CommitTrans(llRet, "TCDataSource")
+            CommitTrans(lbTransBegun, "TCDataSource")
 
         Catch expErr As Exception
-            RollBackTrans(llRet, "TCDataSource")
+            RollBackTrans(lbTransBegun, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTenementNOC", "UpdateNTTenementNOC", expErr.Message)
         End Try
     End Function

@@ -81,17 +81,17 @@ Public Class NTTitleSearch
 #Region "Private functions"
     Private Function CreateNTReport()
         Dim loSQL As New StringBuilder()
-        Dim llRet As Boolean
+        Dim lbTransBegun As Boolean
         Try
             loSQL.Append("INSERT INTO NT_TitleSearchReport ").Append("(ProposalID, AdvFirstName,").Append("AdvMiddleName, AdvLastName,").Append("ReportDate, SearchReceiptNo,")
             loSQL.Append("ReportRemarks) ").Append("VALUES (").Append(mlProposalID & ", ").Append(GetQuote(msAdvFirstname) & ", ").Append(GetQuote(msAdvMiddlename) & ", ").Append(GetQuote(msAdvLastname) & ", ")
             loSQL.Append(GetQuote(mdReportDate) & ", ").Append(GetQuote(msSearchReceiptNo) & ", ").Append(GetQuote(msReportRemarks) & ")")
-            llRet = BeginTrans("TCDataSource")
+            lbTransBegun = BeginTrans("TCDataSource")
             mlReportID = AddData(loSQL.ToString, "NT_TitleSearchReport", "TCDataSource")
             CreateNTReport = mlReportID
-            CommitTrans(llRet, "TCDataSource")
+            CommitTrans(lbTransBegun, "TCDataSource")
         Catch expErr As Exception
-            RollBackTrans(llRet, "TCDataSource")
+            RollBackTrans(lbTransBegun, "TCDataSource")
             CreateNTReport = 0
             mlReportID = 0
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTitleSearch", "CreateNTReport", expErr.Message)
@@ -135,19 +135,19 @@ Public Class NTTitleSearch
 
     Private Function UpdateNTReport()
         Dim loSQL As New StringBuilder()
-        Dim llRet As Boolean
+        Dim lbTransBegun As Boolean
         Try
             loSQL.Append("UPDATE NT_TitleSearchReport ").Append("SET ProposalID = ").Append(mlProposalID & ", ").Append("AdvFirstName = ").Append(GetQuote(msAdvFirstname) & ", ")
             loSQL.Append("AdvMiddleName = ").Append(GetQuote(msAdvMiddlename) & ", ").Append("AdvLastName = ").Append(GetQuote(msAdvLastname) & ", ")
             loSQL.Append("ReportDate = ").Append(GetQuote(mdReportDate) & ", ").Append("SearchReceiptNo = ").Append(GetQuote(msSearchReceiptNo) & ", ")
             loSQL.Append("ReportRemarks = ").Append(GetQuote(msReportRemarks))
             loSQL.Append(" WHERE ReportID = ").Append(mlReportID)
-            llRet = BeginTrans("TCDataSource")
+            lbTransBegun = BeginTrans("TCDataSource")
             UpdateNTReport = UpdateData(loSQL.ToString, "TCDataSource")
-            CommitTrans(llRet, "TCDataSource")
+            CommitTrans(lbTransBegun, "TCDataSource")
 
         Catch expErr As Exception
-            RollBackTrans(llRet, "TCDataSource")
+            RollBackTrans(lbTransBegun, "TCDataSource")
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "NTTitleSearch", "UpdateNTReport", expErr.Message)
         End Try
     End Function
